@@ -1,0 +1,233 @@
+Imports A4Library
+Imports Microsoft.Windows.Controls
+Imports System.ComponentModel
+Partial Public Class Clerk_Parts_Main
+    Inherits System.Windows.Window
+
+    ''' <summary>
+    ''' Looks up one vehicle by its type number and stores the maker, model and type names and the
+    ''' engine codes in the form's s-fields. It then starts a background worker. For example, "4711"
+    ''' is sent as the single id 4711.
+    ''' </summary>
+    Private Sub LoadVehicleDetailsByKtype(ByVal carID As String)
+
+        Dim check As Boolean = False
+        Dim vDetails As A4VehiclesByIds = Nothing
+
+        sCarID = carID
+
+        ' CInt runs outside any Try, so a type number that is not numeric throws here to the
+        ' caller before any request is made. sCarID has already taken the new value by then.
+        Dim carIDArray As Integer?() = {CInt(sCarID)}
+
+        ' The flags ask the service for engine codes and the second detail block only. Axles,
+        ' cabs, wheelbases, secondary types and terms are left out of the reply.
+        Dim vByIdsParam As New ParamVehicleByIds2
+        vByIdsParam.Axles = False
+        vByIdsParam.Cabs = False
+        vByIdsParam.CarIds = carIDArray
+        vByIdsParam.CountryGroupFlag = False
+        ' Every lookup uses the fixed country setting "IT", regardless of where the clerk is.
+        vByIdsParam.CountryUserSetting = "IT"
+        vByIdsParam.MotorCodes = True
+        vByIdsParam.SecondaryTypes = False
+        vByIdsParam.VehicleDetails2 = True
+        vByIdsParam.VehicleTerms = False
+        vByIdsParam.Wheelbases = False
+
+        Try
+            ' This call is in the same Try as the request, so if it fails the request is skipped
+            ' and the fields stay unchanged.
+            CF.setExternalIP()
+            Dim vByIds As List(Of A4VehiclesByIds) = tds.GetVehicleByIds3(vByIdsParam)
+
+            ' Only the first returned vehicle is used. On an empty result the s-fields keep the
+            ' values of the previously loaded vehicle, because nothing here clears them.
+            If (vByIds.Count > 0) Then
+                vDetails = vByIds.Item(0)
+                ' The fields are assigned one by one. If a read fails part-way, the catch swallows
+                ' it, leaving the earlier fields for the new vehicle and the later ones from the
+                ' previous vehicle.
+                sManuID = vDetails.VehicleDetails.ManuId.ToString()
+                sModId = vDetails.VehicleDetails.ModId.ToString()
+                sManuName = vDetails.VehicleDetails2.ManuName
+                sModName = vDetails.VehicleDetails2.ModelName
+                sCarName = vDetails.VehicleDetails2.TypeName
+                ' The engine codes are reduced to one string by CF.getMotorCode before storing.
+                sMotorCodes = CF.getMotorCode(vDetails.MotorCodes)
+                check = True
+            End If
+        Catch ex As Exception
+        End Try
+
+        ' The worker starts whether or not the lookup succeeded, since the Try above swallows
+        ' every failure.
+        Try
+            Dim worker As BackgroundWorker = New BackgroundWorker()
+
+            ' DoWork runs on a thread-pool thread, so it must not touch WPF controls. An exception
+            ' thrown in it does not reach this Try; it arrives in
+            ' RunWorkerCompletedEventArgs.Error instead.
+            AddHandler worker.DoWork,
+                Sub(sender As Object, doWorkEventArgs As DoWorkEventArgs)
+
+                End Sub
+
+            ' RunWorkerCompleted is raised on the thread that called RunWorkerAsync when that
+            ' thread has a synchronization context. From the WPF dispatcher, this handler can
+            ' update controls directly.
+            AddHandler worker.RunWorkerCompleted,
+                Sub(sender As Object, ByVal runWorkerCompletedEventArgs As RunWorkerCompletedEventArgs)
+
+                End Sub
+
+            ' RunWorkerAsync returns at once, so this method ends before the background work does.
+            ' A new worker is created on every call, so repeated lookups never hit the busy-worker
+            ' InvalidOperationException.
+            worker.RunWorkerAsync()
+        Catch ex As Exception
+        End Try
+
+    End Sub
+
+    '''<summary>
+    '''Clerk_Parts control.
+    '''</summary>
+    Friend WithEvents Clerk_Parts As Global.Clerk_Parts.Clerk_Parts_Main
+
+    '''<summary>
+    '''MainBorder control.
+    '''</summary>
+    Friend WithEvents MainBorder As Global.System.Windows.Controls.Border
+
+    '''<summary>
+    '''GridControllo control.
+    '''</summary>
+    Friend WithEvents GridControllo As Global.System.Windows.Controls.Grid
+
+    '''<summary>
+    '''rSuperior control.
+    '''</summary>
+    Friend WithEvents rSuperior As Global.System.Windows.Shapes.Rectangle
+
+    '''<summary>
+    '''bTechData control.
+    '''</summary>
+    Friend WithEvents bTechData As Global.System.Windows.Controls.Button
+
+    '''<summary>
+    '''tiRicercaArticolo control.
+    '''</summary>
+    Friend WithEvents tiRicercaArticolo As Global.System.Windows.Controls.TabItem
+
+    '''<summary>
+    '''tcTagliandi control.
+    '''</summary>
+    Friend WithEvents tcTagliandi As Global.System.Windows.Controls.TabControl
+
+    '''<summary>
+    '''tiRicercaTagliandi control.
+    '''</summary>
+    Friend WithEvents tiRicercaTagliandi As Global.System.Windows.Controls.TabItem
+
+    '''<summary>
+    '''tiTagliandiHidden control.
+    '''</summary>
+    Friend WithEvents tiTagliandiHidden As Global.System.Windows.Controls.TabItem
+
+    '''<summary>
+    '''tcTempari control.
+    '''</summary>
+    Friend WithEvents tcTempari As Global.System.Windows.Controls.TabControl
+
+    '''<summary>
+    '''tiRicercaTempari control.
+    '''</summary>
+    Friend WithEvents tiRicercaTempari As Global.System.Windows.Controls.TabItem
+
+    '''<summary>
+    '''tiTempariHidden control.
+    '''</summary>
+    Friend WithEvents tiTempariHidden As Global.System.Windows.Controls.TabItem
+
+    '''<summary>
+    '''tcRichiami control.
+    '''</summary>
+    Friend WithEvents tcRichiami As Global.System.Windows.Controls.TabControl
+
+    '''<summary>
+    '''tiRicercaRichiami control.
+    '''</summary>
+    Friend WithEvents tiRicercaRichiami As Global.System.Windows.Controls.TabItem
+
+    '''<summary>
+    '''tiRichiamiHidden control.
+    '''</summary>
+    Friend WithEvents tiRichiamiHidden As Global.System.Windows.Controls.TabItem
+
+    '''<summary>
+    '''TxtBoxPlateNumber control.
+    '''</summary>
+    Friend WithEvents TxtBoxPlateNumber As Global.System.Windows.Controls.TextBox
+
+    '''<summary>
+    '''GoPlateNumber control.
+    '''</summary>
+    Friend WithEvents GoPlateNumber As Global.System.Windows.Controls.Button
+
+    '''<summary>
+    '''tiAutovetture control.
+    '''</summary>
+    Friend WithEvents tiAutovetture As Global.System.Windows.Controls.TabItem
+
+    '''<summary>
+    '''tiCommerciali control.
+    '''</summary>
+    Friend WithEvents tiCommerciali As Global.System.Windows.Controls.TabItem
+
+    '''<summary>
+    '''tiElencoMarche control.
+    '''</summary>
+    Friend WithEvents tiElencoMarche As Global.System.Windows.Controls.TabItem
+
+    '''<summary>
+    '''tiCodiceMotore control.
+    '''</summary>
+    Friend WithEvents tiCodiceMotore As Global.System.Windows.Controls.TabItem
+
+    '''<summary>
+    '''bCerca control.
+    '''</summary>
+    Friend WithEvents bCerca As Global.System.Windows.Controls.Button
+
+    '''<summary>
+    '''tFocusParts control.
+    '''</summary>
+    Friend WithEvents tFocusParts As Global.System.Windows.Controls.TextBox
+
+    '''<summary>
+    '''tCercaParts control.
+    '''</summary>
+    Friend WithEvents tCercaParts As Global.System.Windows.Controls.TextBox
+
+    '''<summary>
+    '''bCercaParts control.
+    '''</summary>
+    Friend WithEvents bCercaParts As Global.System.Windows.Controls.Button
+
+    '''<summary>
+    '''bCancelParts control.
+    '''</summary>
+    Friend WithEvents bCancelParts As Global.System.Windows.Controls.Button
+
+    '''<summary>
+    '''lAvvisiParts control.
+    '''</summary>
+    Friend WithEvents lAvvisiParts As Global.System.Windows.Controls.Label
+
+    '''<summary>
+    '''tiElettronica control.
+    '''</summary>
+    Friend WithEvents tiElettronica As Global.System.Windows.Controls.TabItem
+
+End Class

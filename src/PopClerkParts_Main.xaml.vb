@@ -1,0 +1,3 @@
+Partial Public Class PopClerkParts_Main
+
+End Class
