@@ -10,6 +10,8 @@ Module CP_Const
 
     ' path immagini oltre a quella comune
     Friend Const sPathImages As String = "pack://application:,,,/CP_Resources;component/"
+    ' immagine del pulsante aggiorna anagrafiche (letta dallo XAML con x:Static, per questo Public)
+    Public Const srcImgUpdate As String = sPathImages & "Immagini/update.png"
 
     ' tecdoc services
     Friend Const sDocsFromTecdoc As String = "https://webservice.tecalliance.services/pegasus-3-0/documents/YOUR_PROVIDER_ID/{0}/{1}"

@@ -9,7 +9,7 @@ Public Class ClassCrypt
     Dim keyRijndael As String = "REPLACE_WITH_32_CHARACTER_KEY___"
     Dim cartellaNascosta As String = Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) + "\clerk_ws"
 
-    Public Shared aui As net.belrelix.AbsoluteSecurity.AbsoluteUserAuthenticated = Nothing
+    Public Shared aui As net.telvodorsrl.AbsoluteSecurity.AbsoluteUserAuthenticated = Nothing
 
 #Region "Constants"
     Private Const CRYPT_PASSPHRASE As String = "<CRYPT_PASSPHRASE>"
@@ -479,11 +479,11 @@ Public Class ClassCrypt
         End Get
     End Property
 
-    Private Shared _xeCrossGA_WDB_Code As net.belrelix.functions.A4WdbCrossGA() = Nothing
-    Friend Shared ReadOnly Property xeCrossGA_WDB_Code As net.belrelix.functions.A4WdbCrossGA()
+    Private Shared _xeCrossGA_WDB_Code As net.telvodorsrl.functions.A4WdbCrossGA() = Nothing
+    Friend Shared ReadOnly Property xeCrossGA_WDB_Code As net.telvodorsrl.functions.A4WdbCrossGA()
         Get
             If _xeCrossGA_WDB_Code Is Nothing Then
-                Dim crosses As net.belrelix.functions.A4WdbCrossGA() = Nothing
+                Dim crosses As net.telvodorsrl.functions.A4WdbCrossGA() = Nothing
                 Try
                     crosses = A4Library.Originals.Eurotax.EurotaxFunctions.GetGAListFromWDBCode("")
                 Catch ex As Exception

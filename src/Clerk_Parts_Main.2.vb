@@ -7,7 +7,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
 
 #Region "Ricerca Full Paths"
     ' Carica tutti i nodi collegati al veicolo selezionato
-    Private Sub CaricaFullSearchParts()
+    Private Sub LoadFullSeachParts()
         Dim carId As Long
         ' When sCarID is not a valid Long, no request is made and _fullSearchParts is left as it
         ' was.

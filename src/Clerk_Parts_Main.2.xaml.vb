@@ -9,37 +9,13 @@ Imports System.Windows.Input
 Imports System.Windows.Controls.Primitives
 Imports System.Drawing
 Imports System.Windows.Threading
-Imports net.belrelix.functions
+Imports net.telvodorsrl.functions
 
 
 Partial Public NotInheritable Class Clerk_Parts_Main
     Inherits System.Windows.Window
 
-    Friend Shared Property isSoloOriginali As Boolean
 
-    Friend WithEvents imgLogoTerzeParti As System.Windows.Controls.Image
-    Friend WithEvents gNascondiRichiami As System.Windows.Controls.Grid
-    Friend WithEvents rTipo As System.Windows.Shapes.Rectangle
-    Friend WithEvents tcTipo As System.Windows.Controls.TabControl
-    Friend WithEvents bdMarche As System.Windows.Controls.Border
-    Friend WithEvents tcMarche As System.Windows.Controls.TabControl
-    Friend WithEvents gMarche As System.Windows.Controls.Grid
-    Friend WithEvents lbMarche As System.Windows.Controls.ListBox
-    Friend WithEvents bElCompleto As System.Windows.Controls.Button
-    Friend WithEvents iElCompleto As System.Windows.Controls.Image
-    Friend WithEvents SpCodMotore As System.Windows.Controls.StackPanel
-    Friend WithEvents dg1 As Microsoft.Windows.Controls.DataGrid
-    Friend WithEvents dg2 As Microsoft.Windows.Controls.DataGrid
-    Friend WithEvents articoli As uc_articoli
-    Friend WithEvents bImportaRichiami As System.Windows.Controls.Button
-    Friend WithEvents cbCercaComparative As System.Windows.Controls.ComboBox
-    Friend WithEvents tDescrizioneComparative As System.Windows.Controls.TextBlock
-    Friend WithEvents ricercaArt As uc_articoli_dg
-    Friend WithEvents tiCarrello As System.Windows.Controls.TabItem
-    Friend WithEvents bdTecdoc As System.Windows.Controls.Border
-    Friend WithEvents bVeicoloSelezionato As System.Windows.Controls.Button
-    Friend WithEvents iMarca As System.Windows.Controls.Image
-    Friend WithEvents tVeicoloSel As System.Windows.Controls.TextBlock
 
     Private Sub OnInit(sender As Object, e As EventArgs) Handles Me.Loaded
         Dim asmRisorse As Assembly = Assembly.LoadFrom(CP_Const.sPathStartup & "\CP_Resources.dll")
@@ -49,7 +25,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
         Try
             If isSoloOriginali Then
                 dg2.Columns.Item(8).Header = "Body"
-                dg2.Columns.Item(8).Width = New Microsoft.Windows.Controls.DataGridLength(0.9, Microsoft.Windows.Controls.DataGridLengthUnitType.Star)
+                dg2.Columns.Item(8).Width = New System.Windows.Controls.DataGridLength(0.9, System.Windows.Controls.DataGridLengthUnitType.Star)
             End If
             Dim clCarTypeTemp As P_CarType = tcTipo.DataContext
             If clCarTypeTemp IsNot Nothing Then
@@ -483,10 +459,10 @@ Partial Public NotInheritable Class Clerk_Parts_Main
 
     Private Sub lenteDettagli_MouseDown(sender As Object, e As MouseButtonEventArgs)
         Dim grid1 As Grid = sender
-        Dim dgr As Microsoft.Windows.Controls.DataGridRow = CF.FindVisualParent(Of Microsoft.Windows.Controls.DataGridRow)(grid1)
+        Dim dgr As System.Windows.Controls.DataGridRow = CF.FindVisualParent(Of System.Windows.Controls.DataGridRow)(grid1)
         If dgr IsNot Nothing Then
-            Dim cellsPresnter As Microsoft.Windows.Controls.Primitives.DataGridCellsPresenter = CF.FindVisualChild(Of Microsoft.Windows.Controls.Primitives.DataGridCellsPresenter)(dgr)
-            Dim dgCell As Microsoft.Windows.Controls.DataGridCell = cellsPresnter.ItemContainerGenerator.ContainerFromIndex(1)
+            Dim cellsPresnter As System.Windows.Controls.Primitives.DataGridCellsPresenter = CF.FindVisualChild(Of System.Windows.Controls.Primitives.DataGridCellsPresenter)(dgr)
+            Dim dgCell As System.Windows.Controls.DataGridCell = cellsPresnter.ItemContainerGenerator.ContainerFromIndex(1)
 
             Dim cpTemp As TextBlock = dgCell.Content
             Dim sIdVeicolo As String = cpTemp.Text.ToString.Trim
@@ -508,9 +484,9 @@ Partial Public NotInheritable Class Clerk_Parts_Main
                 pe.MakeCode = sManuID
                 pe.ModelCode = sModId
 
-                Dim itemsT As net.belrelix.functions.A4EurotaxModelType() = A4Library.Originals.Eurotax.EurotaxFunctions.GetEurotaxModelTypesByMakeModels(pe)
+                Dim itemsT As net.telvodorsrl.functions.A4EurotaxModelType() = A4Library.Originals.Eurotax.EurotaxFunctions.GetEurotaxModelTypesByMakeModels(pe)
                 If itemsT IsNot Nothing AndAlso itemsT.Count > 0 Then
-                    Dim selVei As net.belrelix.functions.A4EurotaxModelType = itemsT.SingleOrDefault(Function(o) o.Id = id)
+                    Dim selVei As net.telvodorsrl.functions.A4EurotaxModelType = itemsT.SingleOrDefault(Function(o) o.Id = id)
                     If selVei IsNot Nothing Then
                         Dim b1 As P_AllestimentoItem = P_Allestimento.getVeicolo(selVei)
 

@@ -1,5 +1,4 @@
 Imports A4Library
-Imports Microsoft.Windows.Controls
 Imports System.Threading.Thread
 Imports System.Windows
 Imports System.Windows.Controls
@@ -8,30 +7,19 @@ Imports System.Windows.Input
 Partial Public NotInheritable Class Clerk_Parts_Main
     Inherits Window
 
-    Friend WithEvents tiRicercaVeicoli As System.Windows.Controls.TabItem
-    Friend WithEvents tFocus As System.Windows.Controls.TextBox
-    Friend WithEvents tCerca As System.Windows.Controls.TextBox
-    Friend WithEvents lAvvisiMarche As System.Windows.Controls.Label
-    Friend WithEvents gModAll As System.Windows.Controls.Grid
-    Friend WithEvents tiAlbero As System.Windows.Controls.TabItem
-    Friend WithEvents tcCatParts As System.Windows.Controls.TabControl
-    Friend WithEvents tiMeccanica As System.Windows.Controls.TabItem
-    Friend WithEvents lbPartsMain As System.Windows.Controls.ListBox
-    Friend WithEvents tvCatRicambi As System.Windows.Controls.TreeView
-    Friend WithEvents tiArticoli As System.Windows.Controls.TabItem
 
     Private Sub dg2_SelectionChanged(sender As Object, e As SelectionChangedEventArgs) Handles dg2.SelectionChanged
         Me.Cursor = CP_Const.curClock
         If dg2.Items.CurrentPosition >= 0 Then
-            Dim dg As Microsoft.Windows.Controls.DataGrid = sender
+            Dim dg As System.Windows.Controls.DataGrid = sender
             ' ContainerFromItem returns Nothing when the row has no generated container, hence the
             ' check below.
-            Dim dgr As Microsoft.Windows.Controls.DataGridRow = dg.ItemContainerGenerator.ContainerFromItem(e.AddedItems(0))
+            Dim dgr As System.Windows.Controls.DataGridRow = dg.ItemContainerGenerator.ContainerFromItem(e.AddedItems(0))
             If dgr IsNot Nothing Then
                 Dim objAll As P_AllestimentoItem = dgr.DataContext
-                Dim myGridPresenter As Microsoft.Windows.Controls.Primitives.DataGridCellsPresenter = CF.FindVisualChild(Of Microsoft.Windows.Controls.Primitives.DataGridCellsPresenter)(dgr)
+                Dim myGridPresenter As System.Windows.Controls.Primitives.DataGridCellsPresenter = CF.FindVisualChild(Of System.Windows.Controls.Primitives.DataGridCellsPresenter)(dgr)
                 'Determine the DataGridCell column
-                Dim dgc As Microsoft.Windows.Controls.DataGridCell = _
+                Dim dgc As System.Windows.Controls.DataGridCell = _
                    myGridPresenter.ItemContainerGenerator.ContainerFromIndex(1)
                 sCarID = objAll.B_CarId
                 ' sCarID_Speciale starts equal to sCarID. Only controlloVeicoliAI can replace it.
@@ -91,7 +79,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
                 Next
                 ' The cell at column 1 of the chosen row becomes the current cell after the
                 ' selection is cleared.
-                Dim dc As Microsoft.Windows.Controls.DataGridCellInfo = New Microsoft.Windows.Controls.DataGridCellInfo(dgc)
+                Dim dc As System.Windows.Controls.DataGridCellInfo = New System.Windows.Controls.DataGridCellInfo(dgc)
                 dg.UnselectAll()
                 'Set a cell as the current cell
                 dg.CurrentCell = dc
@@ -161,8 +149,8 @@ Partial Public NotInheritable Class Clerk_Parts_Main
             Dim PVeh As P_AlberoRicambi = bePVeh.DataItem
             PVeh.SvuotaColllection()
             controllaTagliandiTempariRichiami()
-            tiAlbero.Visibility = Windows.Visibility.Visible
-            tiArticoli.Visibility = Windows.Visibility.Collapsed
+            tiAlbero.Visibility = System.Windows.Visibility.Visible
+            tiArticoli.Visibility = System.Windows.Visibility.Collapsed
             tcPrinc.SelectedItem = tiAlbero
             mostraButtonVeicolo()
         Catch ex As Exception
@@ -226,7 +214,6 @@ Partial Public NotInheritable Class Clerk_Parts_Main
         End If
     End Sub
 
-    Friend Shared Property isSoloOriginali As Boolean
 
     Private Sub TcMarche_SelectionChanged(sender As Object, e As SelectionChangedEventArgs) Handles tcMarche.SelectionChanged
         If CType(sender, TabControl).SelectedIndex = 0 Then
@@ -369,7 +356,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
         If sMess <> "" OrElse l Is Nothing Then
             lAvvisiMarche.Content = sMess
             tFocus.Focus()
-            lAvvisiMarche.Visibility = Windows.Visibility.Visible
+            lAvvisiMarche.Visibility = System.Windows.Visibility.Visible
         Else
             Dim beAll As BindingExpression = BindingOperations.GetBindingExpression(dg2, ItemsControl.ItemsSourceProperty)
             Dim omain As P_Allestimento = beAll.DataItem
@@ -383,7 +370,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
     End Sub
 
     Private Sub tFocus_LostFocus(sender As Object, e As RoutedEventArgs) Handles tFocus.LostFocus
-        lAvvisiMarche.Visibility = Windows.Visibility.Hidden
+        lAvvisiMarche.Visibility = System.Windows.Visibility.Hidden
         e.Handled = True
     End Sub
 

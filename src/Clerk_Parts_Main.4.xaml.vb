@@ -7,7 +7,6 @@ Imports net.telvodorsrl.ServiceScheduled
 
 Partial Public NotInheritable Class Clerk_Parts_Main
     Inherits Window
-    Implements IDisposable
 
     Private Sub tvTagliandi_SelectedItemChanged(sender As Object, e As RoutedPropertyChangedEventArgs(Of Object))
         Try

@@ -21,10 +21,6 @@ Partial Public NotInheritable Class Clerk_Parts_Main
     Dim mbk As ServiceScheduledTree.SCTreeXMLNodes
     Dim xeTagAllData As IEnumerable(Of XElement)
     Dim xeTagDataRicambi As IEnumerable(Of XElement)
-    Friend WithEvents tFocusTagliandi As TextBox
-    Friend WithEvents lAvvisiTagliandi As Label
-    Friend WithEvents tvTagliandi1 As TreeView
-    Friend WithEvents tvTagliandi2 As TreeView
 
     ''' <summary>
     ''' Builds the maintenance tree from the catalogue when bTagliandiWDB is set, otherwise from the
@@ -143,7 +139,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
         End Try
         ' This line is reached after both success and a caught failure, so the wait cursor is
         ' always restored.
-        Cursor = Windows.Input.Cursors.Arrow
+        Cursor = System.Windows.Input.Cursors.Arrow
     End Sub
 
 

@@ -1,10 +1,10 @@
-Imports net.belrelix
+Imports net.telvodorsrl
 Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Input
 Imports System.ComponentModel
-Imports net.belrelix.ServiceScheduledTree
-Imports net.belrelix.functions
+Imports net.telvodorsrl.ServiceScheduledTree
+Imports net.telvodorsrl.functions
 Imports A4Library
 
 Partial Public NotInheritable Class Clerk_Parts_Main
@@ -30,8 +30,8 @@ Partial Public NotInheritable Class Clerk_Parts_Main
 
     Dim tiLastSel As TabItem = Nothing
     Dim bApertoDaClerk As Boolean = False
-    Dim tipiTagliandiDatiMeccanici As Net.belrelix.ServiceScheduled.AutoDataScheduledOperationsTypes() = Nothing
-    Dim rx As Net.belrelix.RichiamiServices.RichiamiXML = Nothing
+    Dim tipiTagliandiDatiMeccanici As net.telvodorsrl.ServiceScheduled.AutoDataScheduledOperationsTypes() = Nothing
+    Dim rx As net.telvodorsrl.RichiamiServices.RichiamiXML = Nothing
     Dim sTipoTagliandi As String = ""
 
     Public Event stampaCarrello As stampaCarrelloEventHandler
@@ -82,25 +82,10 @@ Partial Public NotInheritable Class Clerk_Parts_Main
     ''' vehicle loading from the catalogue service to Eurotax.
     ''' </summary>
     Friend Shared Property isIxrovia As Boolean = False
+    Friend Shared Property isAsconauto As Boolean = False
     Friend Shared Property isSoloOriginali As Boolean = False
 #End Region
 
-    Friend WithEvents GridPrincipale As System.Windows.Controls.Grid
-    Friend WithEvents bRipristinaMain As System.Windows.Controls.Button
-    Friend WithEvents lSuperior As System.Windows.Controls.Label
-    Friend WithEvents tcSuperior As System.Windows.Controls.TabControl
-    Friend WithEvents spSuperior As System.Windows.Controls.StackPanel
-    Friend WithEvents tcPrinc As System.Windows.Controls.TabControl
-    Friend WithEvents tiVeicolo As System.Windows.Controls.TabItem
-    Friend WithEvents tiRichiami As System.Windows.Controls.TabItem
-    Friend WithEvents bStampaRichiami As System.Windows.Controls.Button
-    Friend WithEvents bStampaCarrello As System.Windows.Controls.Button
-    Friend WithEvents bTrasformaCarrelloInPreventivo As System.Windows.Controls.Button
-    Friend WithEvents bTrasformaCarrelloInOrdineFornitore As System.Windows.Controls.Button
-    Friend WithEvents bUltimeRicercheVeicoli As System.Windows.Controls.Button
-    Friend WithEvents spLoghi As System.Windows.Controls.StackPanel
-    Friend WithEvents iTecdoc As System.Windows.Controls.Image
-    Friend WithEvents bDatiAzienda As System.Windows.Controls.Button
 
     Public Property VehiclePlateNumber As String
         Get
@@ -298,7 +283,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
                         sManuName = If(singleBrand.MakeDescription Is Nothing, "", singleBrand.MakeDescription.Trim)
                         Dim mod_param As New A4Library.Originals.Eurotax.ParamEurotaxModels
                         mod_param.MakeCode = sManuID
-                        Dim models() As net.belrelix.functions.A4EurotaxModel = A4Library.Originals.Eurotax.EurotaxFunctions.GetEurotaxModels(mod_param)
+                        Dim models() As net.telvodorsrl.functions.A4EurotaxModel = A4Library.Originals.Eurotax.EurotaxFunctions.GetEurotaxModels(mod_param)
                         If Not models Is Nothing AndAlso models.Count > 0 Then
                             Dim singleMod = models.SingleOrDefault(Function(m) m.ModelCode.Trim = sModId)
                             ' Appends the manufacturer code in brackets after two spaces, e.g.
@@ -308,7 +293,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
                             Dim mmt_param As New A4Library.Originals.Eurotax.ParamEurotaxByMakeAndModel
                             mmt_param.MakeCode = sManuID
                             mmt_param.ModelCode = sModId
-                            Dim modelTypes() As net.belrelix.functions.A4EurotaxModelType = A4Library.Originals.Eurotax.EurotaxFunctions.GetEurotaxModelTypesByMakeModels(mmt_param)
+                            Dim modelTypes() As net.telvodorsrl.functions.A4EurotaxModelType = A4Library.Originals.Eurotax.EurotaxFunctions.GetEurotaxModelTypesByMakeModels(mmt_param)
                             If Not modelTypes Is Nothing AndAlso modelTypes.Count > 0 Then
                                 Dim singleType = modelTypes.SingleOrDefault(Function(mt) mt.NationalVehicleCode.Trim = sCarID)
                                 If Not singleType Is Nothing Then

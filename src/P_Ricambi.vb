@@ -54,7 +54,7 @@ Public Class P_Ricambi
     ''' Rebuilds the whole list. Original-equipment parts come only when enc holds codes. Catalogue
     ''' articles come only when the originals-only mode is off.
     ''' </summary>
-    Public Sub AddData(ByVal l As List(Of A4GenericArticlesByManufacturer6D), ByVal sCarId As String, ByVal sManuID As String, ByVal sManuName As String, ByVal enc() As net.belrelix.functions.EurotaxNationalCodes)
+    Public Sub AddData(ByVal l As List(Of A4GenericArticlesByManufacturer6D), ByVal sCarId As String, ByVal sManuID As String, ByVal sManuName As String, ByVal enc() As net.telvodorsrl.functions.EurotaxNationalCodes)
         Try
             ' Cleared up front, so an exception later leaves whatever was added before the failure
             ' on screen.

@@ -1,5 +1,5 @@
 Imports System.Collections.ObjectModel
-Imports net.belrelix.ServiceScheduled
+Imports net.telvodorsrl.ServiceScheduled
 
 Public Class P_VeicoliAutodata_1
 

@@ -14,7 +14,7 @@ Public Class PopClerkParts
 
     Private _l As List(Of A4MotorsByCarTypeManuIdTerm) = Nothing
 
-    Private c() As net.belrelix.ServiceScheduled.AutoDataCarCompatibleInfo = Nothing
+    Private c() As net.telvodorsrl.ServiceScheduled.AutoDataCarCompatibleInfo = Nothing
     Private xeCars As IEnumerable(Of XElement) = Nothing
 
     Private _motorIdSelected As Long = 0
@@ -64,7 +64,7 @@ Public Class PopClerkParts
 
     End Sub
 
-    Public Sub New(ByVal cPass() As net.belrelix.ServiceScheduled.AutoDataCarCompatibleInfo)
+    Public Sub New(ByVal cPass() As net.telvodorsrl.ServiceScheduled.AutoDataCarCompatibleInfo)
         InitializeComponent()
 
         c = cPass
@@ -138,12 +138,12 @@ Public Class PopClerkParts
     Private Sub dg_SelectionChanged(ByVal sender As Object, ByVal e As SelectionChangedEventArgs) Handles dg.SelectionChanged
 
         If dg.Items.CurrentPosition >= 0 Then
-            Dim vDataGrid As Microsoft.Windows.Controls.DataGrid = sender
-            Dim vDataGridRow As Microsoft.Windows.Controls.DataGridRow = vDataGrid.ItemContainerGenerator.ContainerFromItem(e.AddedItems(0))
+            Dim vDataGrid As System.Windows.Controls.DataGrid = sender
+            Dim vDataGridRow As System.Windows.Controls.DataGridRow = vDataGrid.ItemContainerGenerator.ContainerFromItem(e.AddedItems(0))
             ' A row with no generated container is ignored and the dialog stays open.
             If vDataGridRow IsNot Nothing Then
-                Dim vDataGridCellsPresenter As Microsoft.Windows.Controls.Primitives.DataGridCellsPresenter = CF.FindVisualChild(Of Microsoft.Windows.Controls.Primitives.DataGridCellsPresenter)(vDataGridRow)
-                Dim vDataGridCellSelected As Microsoft.Windows.Controls.DataGridCell = vDataGridCellsPresenter.ItemContainerGenerator.ContainerFromIndex(0)
+                Dim vDataGridCellsPresenter As System.Windows.Controls.Primitives.DataGridCellsPresenter = CF.FindVisualChild(Of System.Windows.Controls.Primitives.DataGridCellsPresenter)(vDataGridRow)
+                Dim vDataGridCellSelected As System.Windows.Controls.DataGridCell = vDataGridCellsPresenter.ItemContainerGenerator.ContainerFromIndex(0)
 
                 ' The id is read as text from the first column of the row, so that column must
                 ' hold a whole number, or Convert.ToInt64 throws.
@@ -161,8 +161,8 @@ Public Class PopClerkParts
     Private Sub dgUltimeRicerche_SelectionChanged(ByVal sender As Object, ByVal e As SelectionChangedEventArgs) Handles dgUltimeRicerche.SelectionChanged
 
         If dgUltimeRicerche.Items.CurrentPosition >= 0 Then
-            Dim vDataGrid As Microsoft.Windows.Controls.DataGrid = sender
-            Dim vDataGridRow As Microsoft.Windows.Controls.DataGridRow = vDataGrid.ItemContainerGenerator.ContainerFromItem(e.AddedItems(0))
+            Dim vDataGrid As System.Windows.Controls.DataGrid = sender
+            Dim vDataGridRow As System.Windows.Controls.DataGridRow = vDataGrid.ItemContainerGenerator.ContainerFromItem(e.AddedItems(0))
             If vDataGridRow IsNot Nothing Then
                 Dim p1 As P_UltimeRicercheItem = vDataGridRow.DataContext
                 manuIdToPass = p1.manuId

@@ -72,7 +72,7 @@ Public Class PopClerkParts_Main
                 Me.Close()
                 tFocusPop.Focus()
             Else
-                tAvvisi1.Visibility = Windows.Visibility.Visible
+                tAvvisi1.Visibility = System.Windows.Visibility.Visible
             End If
 
             objClassPass = Nothing
@@ -85,7 +85,7 @@ Public Class PopClerkParts_Main
     ''' The warning hides again when the zero-size box loses focus.
     ''' </summary>
     Private Sub tFocusPop_LostFocus(sender As Object, e As RoutedEventArgs) Handles tFocusPop.LostFocus
-        tAvvisi1.Visibility = Windows.Visibility.Hidden
+        tAvvisi1.Visibility = System.Windows.Visibility.Hidden
         e.Handled = True
     End Sub
     Private Sub b_MouseEnter(sender As Object, e As MouseEventArgs) Handles bOk.MouseEnter

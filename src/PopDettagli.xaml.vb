@@ -27,7 +27,7 @@ Public Class PopDettagli
 
         ' When this is true only i and arrayPerTitolo are read, and arrayPerTitolo needs at least
         ' four entries (indexes 0 to 3). Otherwise only v is read.
-        If isSoloOriginali = True Then
+        If Clerk_Parts_Main.isSoloOriginali = True Then
             If i.DaData.ToString.Length > 1 Then rigo5 = i.DaData.ToString("yyyy")
             If i.AData.ToString.Length > 1 Then rigo5 += " - " + i.AData.ToString("yyyy")
 

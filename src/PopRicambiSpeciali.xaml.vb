@@ -9,13 +9,13 @@ Imports System.Windows.Input
 Imports System.Windows.Markup
 Imports System.Windows.Media.Effects
 Class PopRicambiSpeciali
-    Dim oi As net.belrelix.ServiceScheduled.AutoDataOilInformations() = Nothing
+    Dim oi As net.telvodorsrl.ServiceScheduled.AutoDataOilInformations() = Nothing
     Dim oilsWDB As List(Of P_RicambiSpeciali_2) = Nothing
     Dim opRef As String = ""
     Dim desc As String = ""
     Dim rc As P_RicambiCarrello = Nothing
     Friend Event carrelloOil(ByRef rs As P_RicambiSpeciali_2, ByVal sDesc As String)
-    Public Sub New(ByVal oiPass As net.belrelix.ServiceScheduled.AutoDataOilInformations(), ByVal opRefPass As String, ByVal descPass As String, ByVal rcPass As P_RicambiCarrello)
+    Public Sub New(ByVal oiPass As net.telvodorsrl.ServiceScheduled.AutoDataOilInformations(), ByVal opRefPass As String, ByVal descPass As String, ByVal rcPass As P_RicambiCarrello)
 
         ' This call is required by the designer.
         InitializeComponent()
@@ -59,7 +59,7 @@ Class PopRicambiSpeciali
     End Sub
     Private Sub bdCarrelloPreviewMouseDown(sender As Object, e As MouseButtonEventArgs)
         ' The click may land on the inner TextBlock, so walk up to the row holding the part.
-        Dim row As Microsoft.Windows.Controls.DataGridRow = CF.FindVisualParent(Of Microsoft.Windows.Controls.DataGridRow)(e.OriginalSource)
+        Dim row As System.Windows.Controls.DataGridRow = CF.FindVisualParent(Of System.Windows.Controls.DataGridRow)(e.OriginalSource)
         If (row IsNot Nothing) Then
             Dim R As P_RicambiSpeciali_2 = row.DataContext
             ' If no row is found, nothing is sent and the popup stays open.

@@ -13,7 +13,7 @@ Public Class PopTarga
 
     Public Sub New()
         InitializeComponent()
-        If isIxrovia Then Me.Height = 290 Else Me.Height = 235
+        If Clerk_Parts_Main.isIxrovia Then Me.Height = 290 Else Me.Height = 235
     End Sub
 
     Private Sub ciod_Click(sender As Object, e As RoutedEventArgs) Handles ciod.Click

@@ -127,6 +127,8 @@ Namespace A4Library
     End Class
 
     Public Class A4VehicleModels
+        Public Property ModelId As Long
+        Public Property ModelName As String
     End Class
 
     Public Class ParamVehicleIdsByCarTypeManuIdModelIdCriteria3
@@ -153,6 +155,7 @@ Namespace A4Library
     End Class
 
     Public Class A4VehiclesByIds
+        Public Property CarId As Long
         Public Property VehicleDetails As A4VehicleDetails
         Public Property VehicleDetails2 As A4VehicleDetails2
         Public Property MotorCodes As String()
@@ -233,6 +236,10 @@ Namespace A4Library.Originals.Eurotax
             Return New net.telvodorsrl.functions.A4EurotaxModelType() {}
         End Function
 
+        Public Shared Function GetEurotaxTree(nationalVehicleCode As String) As net.telvodorsrl.functions.A4EurotaxTree
+            Return New net.telvodorsrl.functions.A4EurotaxTree
+        End Function
+
         Public Shared Function GetGAListFromWDBCode(s As String) As net.telvodorsrl.functions.A4WdbCrossGA()
             Return New net.telvodorsrl.functions.A4WdbCrossGA() {}
         End Function
@@ -270,6 +277,26 @@ Namespace net.telvodorsrl.functions
         Public Property TypeDescription As String
         Public Property Body As String
         Public Property NationalVehicleCode As String
+        Public Property PowerKw As Double
+        Public Property PowerHp As Double
+        Public Property Capacity As Double
+        Public Property TechnicalCapacity As String
+        Public Property CatalyticConverter As String
+        Public Property FuelType As String
+        Public Property DateFrom As Date
+        Public Property DateTo As Date
+    End Class
+
+    Public Class A4EurotaxTree
+        Public Property TreeNodes As New List(Of A4EurotaxTreeNode)
+    End Class
+
+    Public Class A4EurotaxTreeNode
+        Public Property NodeId As Long
+        Public Property ParentNodeId As Long
+        Public Property Description As String
+        Public Property GenericArticle As Long
+        Public Property Mastercode As String
     End Class
 
     Public Class A4WdbCrossGA

@@ -10,6 +10,10 @@ Namespace A4Library.TelvoDorServices
             Return New net.telvodorsrl.ServiceScheduled.AutoDataScheduledChildNode() {}
         End Function
 
+        Public Function GetRichiami(carId As String) As net.telvodorsrl.RichiamiServices.RichiamiXML
+            Return New net.telvodorsrl.RichiamiServices.RichiamiXML
+        End Function
+
         Public Function GetNodeOilInformations(carId As String, tipo As String, linkId As String) As net.telvodorsrl.ServiceScheduled.AutoDataOilInformations()
             Return New net.telvodorsrl.ServiceScheduled.AutoDataOilInformations() {}
         End Function
@@ -42,6 +46,8 @@ Namespace net.telvodorsrl.ServiceScheduled
     End Class
 
     Public Class AutoDataOilInformations
+        Public Property Opref As String
+        Public Property OpText As String
     End Class
 
 End Namespace
