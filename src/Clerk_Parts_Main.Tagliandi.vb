@@ -185,21 +185,28 @@ Partial Public NotInheritable Class Clerk_Parts_Main
     End Sub
 
     ''' <summary>
-    ''' The expand animation of the oil tree's nodes holds their Height at its end value: once it has
-    ''' run, the nodes take their own height again.
+    ''' The oils of a row of the details: the saved oils for the "Olio Motore" row of the catalogue
+    ''' data, otherwise the service's oils of the row's operation. The oil chosen goes to the cart.
     ''' </summary>
-    Private Sub DoubleAnimation_Completed_1(sender As Object, e As EventArgs)
-        liberaAltezza(tvTagliandi2)
+    Private Sub tvTagliandi3_SelectedItemChanged(sender As Object, e As RoutedPropertyChangedEventArgs(Of Object)) Handles tvTagliandi3.SelectedItemChanged
+        Dim riga As P_TagliandiTV_2 = TryCast(e.NewValue, P_TagliandiTV_2)
+        If riga Is Nothing Then Return
+        Dim w As P_TagliandiTV_1 = CType(gTagliandiTempario.DataContext, P_TagliandiTV_1)
+        Dim pop As PopRicambiSpeciali = Nothing
+        If bTagliandiWDB AndAlso riga.descrizione = "Olio Motore" AndAlso lAllOli.Count > 0 Then
+            pop = New PopRicambiSpeciali(lAllOli, riga.opRef, riga.descrizione, carrello)
+        ElseIf w.oli IsNot Nothing AndAlso w.oli.Any(Function(o) o.Opref = riga.opRef) Then
+            pop = New PopRicambiSpeciali(w.oli, riga.opRef, riga.descrizione, carrello)
+        End If
+        If pop Is Nothing Then Return
+        AddHandler pop.carrelloOil, AddressOf aggiungiOlioCarrello
+        pop.Owner = Me
+        pop.ShowDialog()
+        RemoveHandler pop.carrelloOil, AddressOf aggiungiOlioCarrello
     End Sub
 
-    Private Sub liberaAltezza(ByVal ic As ItemsControl)
-        For Each o As Object In ic.Items
-            Dim tvi As TreeViewItem = TryCast(ic.ItemContainerGenerator.ContainerFromItem(o), TreeViewItem)
-            If tvi IsNot Nothing Then
-                tvi.BeginAnimation(FrameworkElement.HeightProperty, Nothing)
-                liberaAltezza(tvi)
-            End If
-        Next
+    Private Sub aggiungiOlioCarrello(ByRef rs As P_RicambiSpeciali_2, ByVal sDesc As String)
+        carrello.AddData(New P_RicambiCarrelloItem("", rs.id, sDesc & " " & rs.descrizione, 1, 0, ""))
     End Sub
 
     ''' <summary>

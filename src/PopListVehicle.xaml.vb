@@ -12,7 +12,6 @@ Public Class PopListVehicle
     ''' </summary>
     Public Sub New(ktypes As String(), ByVal tds As A4Library.A4TecdocService2)
         InitializeComponent()
-        DataContext = Me
         Dim vehicleList As New List(Of KtypeVehicle)
         'RETRIEVE MODEL
         Dim vParam As New A4Library.ParamVehicleByIds2
@@ -57,6 +56,7 @@ Public Class PopListVehicle
 
         ' Rows are ordered by model name; OrderBy is stable, so equal models keep request order.
         _vehicles = New ObservableCollection(Of KtypeVehicle)(vehicleList.OrderBy(Function(p) p.Model))
+        DataContext = Me
     End Sub
 
     Public ReadOnly Property Vehicles As ObservableCollection(Of KtypeVehicle)
