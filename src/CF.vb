@@ -121,21 +121,11 @@ Module CF
 
 #Region "Veicolo"
     ''' <summary>
-    ''' The engine codes of a vehicle joined by ", ". Each element is a code string or an object
-    ''' with a MotorCode property.
+    ''' The engine codes of a vehicle joined by ", "; none gives "".
     ''' </summary>
-    Friend Function getMotorCode(ByVal motorCodes As Object) As String
+    Friend Function getMotorCode(ByVal motorCodes As IEnumerable(Of String)) As String
         If motorCodes Is Nothing Then Return ""
-        If TypeOf motorCodes Is String Then Return motorCodes
-        Dim l As New List(Of String)
-        For Each c As Object In CType(motorCodes, IEnumerable)
-            If TypeOf c Is String Then
-                l.Add(c)
-            Else
-                l.Add(c.MotorCode)
-            End If
-        Next
-        Return String.Join(", ", l)
+        Return String.Join(", ", motorCodes)
     End Function
 #End Region
 
