@@ -182,17 +182,12 @@ Module CF
 
 #Region "Tempi"
     ''' <summary>
-    ''' Labour time. bCentesimi True: hours in hundredths ("1,5") to sixtieths in the tempario form
-    ''' "h:mm 1:30". False: sixtieths ("h:mm 1:30" or "1:30") to hundredths ("1,50"). Current culture.
+    ''' Labour time: hours in hundredths ("1,5", current culture) in the tempario form "h:mm 1:30".
+    ''' The callers pass bCentesimi True.
     ''' </summary>
     Friend Function sessantesimi(ByVal s As String, ByVal bCentesimi As Boolean) As String
-        If bCentesimi Then
-            Dim minuti As Long = CLng(Math.Round(Double.Parse(s) * 60))
-            Return String.Format("h:mm {0}:{1:00}", minuti \ 60, minuti Mod 60)
-        Else
-            Dim hm() As String = s.Replace("h:mm", "").Trim.Split(":"c)
-            Return (CInt(hm(0)) + CInt(hm(1)) / 60).ToString("0.00")
-        End If
+        Dim minuti As Long = CLng(Math.Round(Double.Parse(s) * 60))
+        Return String.Format("h:mm {0}:{1:00}", minuti \ 60, minuti Mod 60)
     End Function
 
     ''' <summary>
@@ -211,7 +206,7 @@ Module CF
 
     ''' <summary>
     ''' Adds the value under the criterion, creating the criterion when missing. An existing value
-    ''' keeps its width unless bSostituisci is True.
+    ''' keeps its first width (the callers pass bSostituisci False).
     ''' </summary>
     Friend Sub aggiungiCriterio(ByVal nome As String, ByVal valore As String, ByVal larghezza As Double, ByVal criteri As Dictionary(Of String, Dictionary(Of String, Double)), ByVal bSostituisci As Boolean)
         If Not criteri.ContainsKey(nome) Then
@@ -219,8 +214,6 @@ Module CF
         End If
         If Not criteri(nome).ContainsKey(valore) Then
             criteri(nome).Add(valore, larghezza)
-        ElseIf bSostituisci Then
-            criteri(nome)(valore) = larghezza
         End If
     End Sub
 

@@ -193,7 +193,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
         If riga Is Nothing Then Return
         Dim w As P_TagliandiTV_1 = CType(gTagliandiTempario.DataContext, P_TagliandiTV_1)
         Dim pop As PopRicambiSpeciali = Nothing
-        If bTagliandiWDB AndAlso riga.descrizione = "Olio Motore" AndAlso lAllOli.Count > 0 Then
+        If bTagliandiWDB AndAlso riga.descrizione.StartsWith("Olio Motore") AndAlso lAllOli.Count > 0 Then
             pop = New PopRicambiSpeciali(lAllOli, riga.opRef, riga.descrizione, carrello)
         ElseIf w.oli IsNot Nothing AndAlso w.oli.Any(Function(o) o.Opref = riga.opRef) Then
             pop = New PopRicambiSpeciali(w.oli, riga.opRef, riga.descrizione, carrello)

@@ -70,10 +70,10 @@ Public Class P_AlberoRicambi : Implements INotifyPropertyChanged
     ''' </summary>
     Public Sub AddData(id As Long, figli As List(Of A4LinkedChildNodesAllLinkingTargetD), oe As List(Of A4LinkedChildNodesAllLinkingTargetD))
         Dim nodi As List(Of A4LinkedChildNodesAllLinkingTargetD) = figli.Union(oe, New comparerA4LinkedChildNodesAllLinkingTargetD).ToList
-        _AlberoRicambiList.Clear()
-        For Each n As P_AlberoRicambi In figliDi(id, nodi)
-            _AlberoRicambiList.Add(n)
-        Next
+        ' A new list, so its view starts on the first node: tvCatRicambi_SelectedItemChanged acts only
+        ' when the current position is not before the first.
+        _AlberoRicambiList = New ObservableCollection(Of P_AlberoRicambi)(figliDi(id, nodi))
+        OnPropertyChanged("AlberoRicambiList")
     End Sub
 
     ''' <summary>

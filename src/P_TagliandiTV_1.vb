@@ -25,10 +25,6 @@ Public Class P_TagliandiTV_1
     ''' The oils the repair service gives for the node whose parts are shown.
     ''' </summary>
     Public Property oli As AutoDataOilInformations() = Nothing
-    ''' <summary>
-    ''' The catalogue car whose parts are shown.
-    ''' </summary>
-    Public Property carId As String = ""
 
     Public Sub New()
         _TagliandiTVList = New ObservableCollection(Of P_TagliandiTV_2)
@@ -93,7 +89,6 @@ Public Class P_TagliandiTV_1
     ''' </summary>
     Public Sub addDataRicambiWDB(ByVal d As Dictionary(Of String(), List(Of Integer?)), ByVal carIdPass As String)
         SvuotaColllection()
-        carId = carIdPass
         For Each kv As KeyValuePair(Of String(), List(Of Integer?)) In d
             _TagliandiTVList.Add(New P_TagliandiTV_2(kv.Key(0) & " - " & kv.Key(1), "", kv.Value))
         Next
