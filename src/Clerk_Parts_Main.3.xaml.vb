@@ -291,10 +291,10 @@ Partial Public NotInheritable Class Clerk_Parts_Main
                 End If
             End If
             Dim d = New dCodMotore(AddressOf cercaCodMotore)
-            ' The delegate's BeginInvoke runs cercaCodMotore on a worker thread, even when sMess
+            ' Task.Run runs cercaCodMotore on a worker thread, even when sMess
             ' already holds a validation message, so every outcome reaches the label through the
             ' same path. The clock cursor stays on until aggiornaUI resets it.
-            d.BeginInvoke(sMess, lMotorID, Nothing, Nothing)
+            System.Threading.Tasks.Task.Run(Sub() d.Invoke(sMess, lMotorID))
         Catch ex As Exception
         End Try
         e.Handled = True

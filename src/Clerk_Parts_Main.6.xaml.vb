@@ -78,7 +78,7 @@ Partial Public Class Clerk_Parts_Main
             ' update controls directly.
             AddHandler worker.RunWorkerCompleted,
                 Sub(sender As Object, ByVal runWorkerCompletedEventArgs As RunWorkerCompletedEventArgs)
-
+                    If check Then gotoTree()
                 End Sub
 
             ' RunWorkerAsync returns at once, so this method ends before the background work does.

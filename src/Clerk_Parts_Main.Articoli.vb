@@ -16,16 +16,23 @@ Partial Public NotInheritable Class Clerk_Parts_Main
     ''' <summary>
     ''' Loads the articles of the chosen parts group into articoli and opens their tab. a is the chosen
     ''' leaf of tvCatRicambi, or the tree's root (node 0) when the group of lbPartsMain is loaded
-    ''' directly: then the group is lAssemblyGroupNodeId. A4Library has no call that lists the
-    ''' articles of a group, nor one that gives the vehicle's Eurotax national codes: the generic
-    ''' articles come from the vehicle's original-equipment tree (m.e, originals mode only) and
-    ''' P_Ricambi.AddData gets no codes, so the Eurotax parts it would add from them do not come.
-    ''' x and y are not used.
+    ''' directly: then the group is lAssemblyGroupNodeId. The articles come from the catalogue, or in
+    ''' originals mode from the vehicle's original-equipment tree (m.e). No call gives the vehicle's
+    ''' Eurotax national codes, so P_Ricambi.AddData gets none and adds no Eurotax parts. x and y are
+    ''' not used.
     ''' </summary>
     Private Sub valorizzaArticoli(ByVal a As P_AlberoRicambi, ByVal m As P_MainParts, ByVal x As Object, ByVal y As Object)
         lAssemblyGroupNodeIdTree = If(a.AssemblyGroupNodeId > 0, a.AssemblyGroupNodeId, lAssemblyGroupNodeId)
         Dim l As New List(Of A4GenericArticlesByManufacturer6D)
-        If m.e IsNot Nothing Then
+        If Not isSoloOriginali Then
+            ' The catalogue's articles of the group for the vehicle.
+            Dim pa As New A4Library.ParamGenericArticlesByManufacturer6
+            pa.LinkingTargetId = sCarID
+            pa.LinkingTargetType = clCarType.LinkedTargetType
+            pa.AssemblyGroupNodeId = lAssemblyGroupNodeIdTree
+            Call CF.setExternalIP()
+            l.AddRange(From g In tds.GetGenericArticlesByManufacturer6(pa) Select New A4GenericArticlesByManufacturer6D(g))
+        ElseIf m.e IsNot Nothing Then
             ' The chosen node and every node below it.
             Dim nodi As New List(Of Long) From {lAssemblyGroupNodeIdTree}
             Dim i As Integer = 0

@@ -32,6 +32,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
         tiAlbero.Visibility = Visibility.Collapsed
         tiArticoli.Visibility = Visibility.Collapsed
         bVeicoloSelezionato.Visibility = Visibility.Collapsed
+        controllaTagliandiTempariRichiami()
     End Sub
 
     ''' <summary>
@@ -272,7 +273,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
     ''' Opens the company data (ca) to change them; impostaDatiAzienda saves them and runs the
     ''' registration check again. Cancelling leaves the window open.
     ''' </summary>
-    Private Sub btnAnagraficheAggiorna_Click(sender As Object, e As RoutedEventArgs)
+    Private Sub btnAnagraficheAggiorna_Click(sender As Object, e As RoutedEventArgs) Handles bDatiAzienda.Click
         Dim sPassReturn As String = ""
         impostaDatiAzienda(sPassReturn, New ClassCrypt, False)
         mostraAnagrafiche()

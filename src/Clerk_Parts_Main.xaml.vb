@@ -75,7 +75,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
     Dim xeCarsForClient As IEnumerable(Of XElement) = Nothing
     Dim xeCarForClient As XElement = Nothing
 
-    Dim _vehiclePlateNumber As String
+    Dim _vehiclePlateNumber As String = ""
 
     ''' <summary>
     ''' Shared, so the setting applies to every window of this class. isSoloOriginali switches

@@ -46,6 +46,10 @@ Namespace A4Library
             Return New List(Of A4VehiclesByIds)
         End Function
 
+        Public Function GetGenericArticlesByManufacturer6(p As ParamGenericArticlesByManufacturer6) As List(Of A4GenericArticlesByManufacturer6)
+            Return New List(Of A4GenericArticlesByManufacturer6)
+        End Function
+
         Public Function GetMotorsByCarTypeManuIdTerm2(p As ParamMotorsByCarTypeManuIdTerm) As List(Of A4MotorsByCarTypeManuIdTerm)
             Return New List(Of A4MotorsByCarTypeManuIdTerm)
         End Function
@@ -186,6 +190,12 @@ Namespace A4Library
         Public Property FuelType As String
         Public Property FuelTypeProcess As String
         Public Property TypeNumber As Long
+    End Class
+
+    Public Class ParamGenericArticlesByManufacturer6
+        Public Property LinkingTargetId As Long
+        Public Property LinkingTargetType As String
+        Public Property AssemblyGroupNodeId As Long
     End Class
 
     Public Class ParamMotorsByCarTypeManuIdTerm
