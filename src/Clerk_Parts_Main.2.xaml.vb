@@ -23,6 +23,16 @@ Partial Public NotInheritable Class Clerk_Parts_Main
         Dim resName As String = asmRisorse.GetName().Name & ".g"
         Dim rm As ResourceManager = New ResourceManager(resName, asmRisorse)
         Try
+            If bApertoDaClerk = False Then
+                Dim c As New Clerk_Parts.ClassCrypt
+                Dim sPassReturn As String = ""
+                If c.controlliPreliminari(CP_Const.sPathDati, "", sPassReturn, False) Then
+                    apriServizioSpecialIntro()
+                Else
+                    impostaDatiAzienda(sPassReturn, c, True)
+                End If
+            End If
+
             If isSoloOriginali Then
                 dg2.Columns.Item(8).Header = "Body"
                 dg2.Columns.Item(8).Width = New System.Windows.Controls.DataGridLength(0.9, System.Windows.Controls.DataGridLengthUnitType.Star)
@@ -113,16 +123,6 @@ Partial Public NotInheritable Class Clerk_Parts_Main
                 End If
             Catch ex As Exception
             End Try
-
-            If bApertoDaClerk = False Then
-                Dim c As New Clerk_Parts.ClassCrypt
-                Dim sPassReturn As String = ""
-                If c.controlliPreliminari(CP_Const.sPathDati, "", sPassReturn, False) Then
-                    apriServizioSpecialIntro()
-                Else
-                    impostaDatiAzienda(sPassReturn, c, True)
-                End If
-            End If
 
             If System.IO.File.Exists(CP_Const.sPathStartup & "\RiepilogoAggiornamenti.txt") = True Then
                 Dim _File As New System.IO.FileInfo(CP_Const.sPathStartup & "\RiepilogoAggiornamenti.txt")

@@ -17,8 +17,8 @@ Partial Public NotInheritable Class Clerk_Parts_Main
                     Cursor = curClock
 
                     vs.id = tipiTagliandi(0).AutodataCarID
-                    ' The "Controlli" child takes the parent's description as its id. The
-                    ' "Ricambi" child further down takes the car id that was just stored in vs.id.
+                    ' Both children take the schedule's description as their id: the data rows
+                    ' carry it in Revisioni_Riviste_Vicino.
                     vs.TagliandiList.Add(New P_Tagliandi With {.id = vs.desc,
                                           .linkId = vs.linkId,
                                           .desc = "Controlli",
@@ -33,7 +33,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
                          Where(Function(na) na.Attribute("header").Value = "Controlli_Ricambi").
                          Any Then
 
-                        vs.TagliandiList.Add(New P_Tagliandi With {.id = vs.id,
+                        vs.TagliandiList.Add(New P_Tagliandi With {.id = vs.desc,
                                               .linkId = vs.linkId,
                                               .desc = "Ricambi",
                                               .opSeq = vs.opSeq})
@@ -59,7 +59,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
                                 ' checks. Rows with a marker are left for the parts branch.
                                 Dim xeControlloVerificaAll = (From xa In xeTagAllData
                                                               Where xa.HasElements AndAlso xa.<Controlli_Ricambi>.Value.Length <= 0 AndAlso
-                                                              xa.<Revisioni_Riviste_Vicino>.Value = vs.desc
+                                                              xa.<Revisioni_Riviste_Vicino>.Value = vs.id
                                                               Join xb In ClassCrypt.xeControlli
                                                               On xa.<Autodata_Ctrl_ID>.Value Equals xb.<KLDOpSeq>.Value
                                                               Join j In ClassCrypt.xeVerifiche
@@ -115,7 +115,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
                                 lTagliandi3.Content = "Operazioni di manutenzione - Ricambi:"
 
                                 Dim xeControlloVerificaAll = From x In xeTagDataRicambi
-                                                             Where x.HasElements AndAlso x.<Revisioni_Riviste_Vicino>.Value = vs.desc AndAlso
+                                                             Where x.HasElements AndAlso x.<Revisioni_Riviste_Vicino>.Value = vs.id AndAlso
                                                              Not x.<Controlli_Ricambi>.Value = "Controlli-Ricambi"
                                                              Join y In ClassCrypt.xeControlli
                                                              On x.<Autodata_Ctrl_ID>.Value Equals y.<KLDOpSeq>.Value

@@ -127,6 +127,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
     End Property
 
     Public Sub New(ByVal iTipoAperturaPass As Integer, ByVal sVeicolo As String)
+        bApertoDaClerk = True
 
         ' Application resources must be in place before FindResource and InitializeComponent look
         ' up resources.
@@ -316,7 +317,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
                 pv.CarIds = sIds
                 pv.CountryGroupFlag = False
                 pv.CountryUserSetting = "IT"
-                pv.MotorCodes = False
+                pv.MotorCodes = True
                 pv.SecondaryTypes = False
                 pv.VehicleDetails2 = True
                 pv.VehicleTerms = False
@@ -369,6 +370,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
 
         Try
             InitializeComponent()
+            CP_Const.sNomeApp = Me.FindResource("resAppName").ToString
 
             ' Without a network interface the window closes before any path or service setup.
             If System.Net.NetworkInformation.NetworkInterface.GetIsNetworkAvailable() = False Then
@@ -381,6 +383,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
 
             ShowInTaskbar = True
 
+            bStampaCarrello.Visibility = Visibility.Collapsed
             bTrasformaCarrelloInPreventivo.Visibility = Visibility.Collapsed
             bTrasformaCarrelloInOrdineFornitore.Visibility = Visibility.Collapsed
 

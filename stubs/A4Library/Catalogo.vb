@@ -20,10 +20,8 @@ Namespace A4Library
         Public Shared Sub LogOutServices(registrationNo As String)
         End Sub
 
-        ' Elements 2 to 4 are this assembly's own version numbers.
         Public Function GetPegasusVersionInfo() As String()
-            Dim v As Version = GetType(A4TecdocService2).Assembly.GetName().Version
-            Return {"", "", v.Major.ToString, v.Minor.ToString, v.Build.ToString}
+            Return New String() {}
         End Function
 
         Public Function GetLinkedChildNodesAllLinkingTarget2(p As ParamLinkedChildNodesAllLink) As List(Of A4LinkedChildNodesAllLinkingTarget)

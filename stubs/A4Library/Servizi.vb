@@ -80,12 +80,7 @@ Namespace net.telvodorsrl.ServiceScheduledTree
         Public Property StdTime As Double
         Public Property ScheduledChildNodes As AutoDataScheduledChildNode()
 
-        ' True when the node has child nodes (the tree shows it with an icon).
-        Public ReadOnly Property TabHasChildData As Boolean
-            Get
-                Return ScheduledChildNodes IsNot Nothing AndAlso ScheduledChildNodes.Length > 0
-            End Get
-        End Property
+        Public Property TabHasChildData As Boolean
     End Class
 
     Public Class AutoDataScheduledChildNode
