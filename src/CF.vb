@@ -31,9 +31,48 @@ Module CF
 
 #Region "Marche"
     ''' <summary>
-    ''' Eurotax make code -> {IDMarca of table P_MarcheBase, brand name}. Nothing in the program fills it.
+    ''' Eurotax make code -> {IDMarca of table P_MarcheBase, brand name}, filled when originals mode
+    ''' starts (valorizzaCrossMarcheEurotax).
     ''' </summary>
     Friend ReadOnly lCrossMarcheEurotaxTecdocAI As New Dictionary(Of String, String())
+
+    ''' <summary>
+    ''' Fills lCrossMarcheEurotaxTecdocAI from the Eurotax brands and the brands of table P_MarcheBase.
+    ''' A failure leaves it empty, and originals mode without brands.
+    ''' </summary>
+    Friend Sub valorizzaCrossMarcheEurotax()
+        Dim marche As New Dictionary(Of String, String)
+        Try
+            Using connection As New OleDbConnection(CP_Const.sConn)
+                connection.Open()
+                Using command As New OleDbCommand("SELECT IDMarca, NomeMarca FROM P_MarcheBase;", connection)
+                    Using dr As OleDbDataReader = command.ExecuteReader
+                        Do While dr.Read
+                            marche(dr("NomeMarca").ToString.Trim.ToUpper) = dr("IDMarca").ToString.Trim
+                        Loop
+                    End Using
+                End Using
+            End Using
+            incrociaMarcheEurotax(A4Library.Originals.Eurotax.EurotaxFunctions.GetEurotaxBrands, marche)
+        Catch ex As Exception
+            lCrossMarcheEurotaxTecdocAI.Clear()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Each Eurotax brand whose name, in capitals and without outer spaces, is a key of marche (the
+    ''' table's names the same way -> IDMarca) goes into lCrossMarcheEurotaxTecdocAI under its make code.
+    ''' </summary>
+    Friend Sub incrociaMarcheEurotax(brands() As net.telvodorsrl.functions.A4EurotaxBrand, marche As Dictionary(Of String, String))
+        lCrossMarcheEurotaxTecdocAI.Clear()
+        If brands Is Nothing Then Return
+        For Each b As net.telvodorsrl.functions.A4EurotaxBrand In brands
+            Dim nome As String = If(b.MakeDescription, "").Trim
+            If marche.ContainsKey(nome.ToUpper) Then
+                lCrossMarcheEurotaxTecdocAI(b.MakeCode.Trim) = {marche(nome.ToUpper), nome}
+            End If
+        Next
+    End Sub
 
     ''' <summary>
     ''' Eurotax make codes enabled for Ixrovia. Nothing in the program fills it.

@@ -191,6 +191,7 @@ Public Class ClassCrypt
             End If
             If aui?.OEOnly Then
                 Clerk_Parts_Main.isSoloOriginali = True
+                CF.valorizzaCrossMarcheEurotax()
             End If
         End If
     End Sub

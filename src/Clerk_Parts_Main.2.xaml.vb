@@ -305,6 +305,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
                     gMarche.Margin = New Thickness(gMarche.Margin.Left, 22, gMarche.Margin.Right, gMarche.Margin.Bottom - 35)
 
                     tcMarche.Visibility = Visibility.Hidden
+                    iElCompleto.Source = New System.Windows.Media.Imaging.BitmapImage(New Uri("pack://application:,,,/CP_Resources;component/Immagini/NOLOGO.png", UriKind.Absolute))
 
                     btemp.GetDataFromDB_AI()
                 Else
@@ -410,17 +411,8 @@ Partial Public NotInheritable Class Clerk_Parts_Main
                     If isSoloOriginali Then
                         btemp.GetData_A4VehicleSemplifiedAI(sManuID, sModId)
                     Else
-                        Dim vic As New A4Library.ParamVehicleIdsByCarTypeManuIdModelIdCriteria3
-                        vic.LinkedTargetType = clCarType.LinkedTargetType
-                        vic.manuId = sManuID
-                        vic.modId = sModId
-                        CF.setExternalIP()
-                        Dim cic As List(Of A4Library.A4VehicleIdsByCarTypeManuIdModelIdCriteria3) = tds.GetVehicleIdsByCriteria(vic)
-                        If cic IsNot Nothing AndAlso cic.Count > 0 Then
-                            Dim ltemp As New List(Of A4Library.A4VehiclesByIds)
-                            For IndexRichieste As Integer = 0 To Convert.ToInt32(Math.Truncate(cic.Count / 25))
-                                ltemp.AddRange(get25vehicles(cic.Select(Function(f) CType(f.carId, Integer?)).Skip(IndexRichieste * 25).Take(25).ToArray))
-                            Next
+                        Dim ltemp As List(Of A4Library.A4VehiclesByIds) = veicoliDelModello(sModId)
+                        If ltemp.Count > 0 Then
                             btemp.GetData_A4VehiclesByIds(ltemp)
                         End If
                     End If
@@ -431,6 +423,25 @@ Partial Public NotInheritable Class Clerk_Parts_Main
         Me.Cursor = Cursors.Arrow
         e.Handled = True
     End Sub
+
+    ''' <summary>
+    ''' The catalogue's trims of model modId of the brand sManuID for the car type, asked 25 at a time.
+    ''' </summary>
+    Private Function veicoliDelModello(modId As String) As List(Of A4Library.A4VehiclesByIds)
+        Dim ltemp As New List(Of A4Library.A4VehiclesByIds)
+        Dim vic As New A4Library.ParamVehicleIdsByCarTypeManuIdModelIdCriteria3
+        vic.LinkedTargetType = clCarType.LinkedTargetType
+        vic.manuId = sManuID
+        vic.modId = modId
+        CF.setExternalIP()
+        Dim cic As List(Of A4Library.A4VehicleIdsByCarTypeManuIdModelIdCriteria3) = tds.GetVehicleIdsByCriteria(vic)
+        If cic IsNot Nothing AndAlso cic.Count > 0 Then
+            For IndexRichieste As Integer = 0 To Convert.ToInt32(Math.Truncate(cic.Count / 25))
+                ltemp.AddRange(get25vehicles(cic.Select(Function(f) CType(f.carId, Integer?)).Skip(IndexRichieste * 25).Take(25).ToArray))
+            Next
+        End If
+        Return ltemp
+    End Function
 
     Private Function get25vehicles(l As Integer?()) As List(Of A4Library.A4VehiclesByIds)
         Dim toRet As New List(Of A4Library.A4VehiclesByIds)
@@ -486,7 +497,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
 
                 Dim itemsT As net.telvodorsrl.functions.A4EurotaxModelType() = A4Library.Originals.Eurotax.EurotaxFunctions.GetEurotaxModelTypesByMakeModels(pe)
                 If itemsT IsNot Nothing AndAlso itemsT.Count > 0 Then
-                    Dim selVei As net.telvodorsrl.functions.A4EurotaxModelType = itemsT.SingleOrDefault(Function(o) o.Id = id)
+                    Dim selVei As net.telvodorsrl.functions.A4EurotaxModelType = itemsT.SingleOrDefault(Function(o) o.NationalVehicleCode.Trim = id)
                     If selVei IsNot Nothing Then
                         Dim b1 As P_AllestimentoItem = P_Allestimento.getVeicolo(selVei)
 

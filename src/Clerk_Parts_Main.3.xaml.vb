@@ -109,6 +109,9 @@ Partial Public NotInheritable Class Clerk_Parts_Main
 
     Private Sub gotoTree()
         Try
+            ' The vehicle section first: coming back from the article search restores the tabs'
+            ' visibilities, which the vehicle's tabs below then set.
+            tcSuperior.SelectedItem = tiRicercaVeicoli
             ' The clock is set only if the cursor is the arrow, so a caller's clock is kept. The
             ' end of the method always restores the arrow.
             If Me.Cursor Is Cursors.Arrow Then

@@ -214,7 +214,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main : Inherits Window : Impleme
         If k = "invio" AndAlso tcPrinc.SelectedIndex = 1 Then
 
         ElseIf k = "invio" AndAlso tcPrinc.SelectedIndex = 6 Then 'ricerca comparativa
-            cercaComparative()
+            cercaParts()
 
         ElseIf k <> "invio" AndAlso k <> "" Then
             If tcPrinc.SelectedIndex = 0 Then
@@ -415,8 +415,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main : Inherits Window : Impleme
     Private Sub GoPlateNumber_Click(sender As Object, e As RoutedEventArgs)
         Try
             If Not String.IsNullOrEmpty(VehiclePlateNumber.Trim) Then
-                ' This is a relative path, resolved against the current working directory.
-                Dim FILEA4DB As String = "DATI\azienda.mdb"
+                Dim FILEA4DB As String = CP_Const.sPathDati & "\azienda.mdb"
                 ' Stays True unless the local database yields a usable code. A missing file, no
                 ' matching plate, a bad format or a swallowed database error all fall through to
                 ' the lookup data.
@@ -453,7 +452,9 @@ Partial Public NotInheritable Class Clerk_Parts_Main : Inherits Window : Impleme
                 If bCheckWeb Then
                     CF.setExternalIP()
                     Dim xDocTek As XmlDocument = New XmlDocument()
-                    xDocTek.Load("E:\\" & "AC333MV.txt")
+                    ' The lookup reply of the plate typed; without one the plate is not found.
+                    Dim sFileTarga As String = CP_Const.sPathDati & "\" & VehiclePlateNumber.Trim & ".txt"
+                    If File.Exists(sFileTarga) Then xDocTek.Load(sFileTarga)
                     ' Each IDTYPVEH element is one candidate vehicle; elements with blank or
                     ' too-short text are dropped.
                     Dim vehiclesFounded As XmlNodeList = xDocTek.GetElementsByTagName("IDTYPVEH")

@@ -5,9 +5,10 @@ Partial Public Class Clerk_Parts_Main
     Inherits System.Windows.Window
 
     ''' <summary>
-    ''' Looks up one vehicle by its type number and stores the maker, model and type names and the
-    ''' engine codes in the form's s-fields. It then starts a background worker. For example, "4711"
-    ''' is sent as the single id 4711.
+    ''' Looks up one vehicle by its type number and stores the maker, model and type names, the
+    ''' engine codes and the power in the form's s-fields. It then starts a background worker that
+    ''' opens the vehicle as a recent-vehicle pick does. For example, "4711" is sent as the single
+    ''' id 4711.
     ''' </summary>
     Private Sub LoadVehicleDetailsByKtype(ByVal carID As String)
 
@@ -55,6 +56,7 @@ Partial Public Class Clerk_Parts_Main
                 sCarName = vDetails.VehicleDetails2.TypeName
                 ' The engine codes are reduced to one string by CF.getMotorCode before storing.
                 sMotorCodes = CF.getMotorCode(vDetails.MotorCodes)
+                sPotenza = String.Format("{0} CV - {1} KW", vDetails.VehicleDetails2.PowerHP, vDetails.VehicleDetails2.PowerKW)
                 check = True
             End If
         Catch ex As Exception
@@ -75,10 +77,11 @@ Partial Public Class Clerk_Parts_Main
 
             ' RunWorkerCompleted is raised on the thread that called RunWorkerAsync when that
             ' thread has a synchronization context. From the WPF dispatcher, this handler can
-            ' update controls directly.
+            ' update controls directly. loadUltimoVeicolo resets the window, sets every field
+            ' and branches by the opening mode; a type number is a passenger car's (car type "1").
             AddHandler worker.RunWorkerCompleted,
                 Sub(sender As Object, ByVal runWorkerCompletedEventArgs As RunWorkerCompletedEventArgs)
-                    If check Then gotoTree()
+                    If check Then loadUltimoVeicolo(sManuID, sModId, sCarID, sManuName, sModName, sCarName, Date.MinValue, Date.MinValue, sMotorCodes, "1", sPotenza)
                 End Sub
 
             ' RunWorkerAsync returns at once, so this method ends before the background work does.

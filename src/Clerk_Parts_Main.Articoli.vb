@@ -62,7 +62,8 @@ Partial Public NotInheritable Class Clerk_Parts_Main
     ''' </summary>
     Private Sub apriWinBinocolo(ByVal item As P_RicambiItem, ByVal dettaglio As P_RicambiDettaglio)
         tCercaParts.Text = dettaglio.articleNumber
-        cercaComparative()
+        tcPrinc.SelectedIndex = 6
+        cercaParts()
     End Sub
 
     ''' <summary>

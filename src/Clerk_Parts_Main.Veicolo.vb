@@ -26,6 +26,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
     ''' </summary>
     Private Sub darnovRicerca()
         sCarID = "" : sCarID_Speciale = ""
+        tVeicoloSel.Text = "" : iMarca.Source = Nothing
         sCarName = "" : sMotorCodes = "" : sPotenza = ""
         dDaData = Date.MinValue : dAData = Date.MinValue
         _fullSearchParts.Clear()
@@ -37,13 +38,14 @@ Partial Public NotInheritable Class Clerk_Parts_Main
 
     ''' <summary>
     ''' Back to the start: no brand, model or vehicle chosen, the brand list of the current vehicle
-    ''' type reloaded and the vehicle search shown.
+    ''' type reloaded and the vehicle search shown. The section is switched first, since coming back
+    ''' from the article search restores the tabs' visibilities that darnovRicerca then sets.
     ''' </summary>
     Private Sub ripristinaInizio()
+        tcSuperior.SelectedItem = tiRicercaVeicoli
         darnovRicerca()
         sManuID = "" : sModId = ""
         sManuName = "" : sModName = ""
-        tcSuperior.SelectedItem = tiRicercaVeicoli
         tcPrinc.SelectedItem = tiVeicolo
         tcMarche.SelectedItem = tiElencoMarche
         lbMarche.UnselectAll()
@@ -187,13 +189,30 @@ Partial Public NotInheritable Class Clerk_Parts_Main
     End Sub
 
     ''' <summary>
-    ''' The comparative search (Enter on tab 6, or the CONFRONTA button): opens tab 6 and runs the
-    ''' search by code of bCercaParts.
+    ''' CONFRONTA: the trims of the models selected in dg1 together in dg2, where their technical
+    ''' columns stand side by side; each row carries its model. They are loaded as
+    ''' dg1_SelectionChanged loads one model's.
     ''' </summary>
-    Private Sub cercaComparative(Optional sender As Object = Nothing, Optional e As RoutedEventArgs = Nothing)
-        tcPrinc.SelectedIndex = 6
-        bCercaParts.RaiseEvent(New RoutedEventArgs(Button.ClickEvent))
-        If e IsNot Nothing Then e.Handled = True
+    Private Sub cercaComparative(sender As Object, e As RoutedEventArgs)
+        Me.Cursor = CP_Const.curClock
+        Try
+            Dim modelli As List(Of P_ModelloItem) = dg1.SelectedItems.OfType(Of P_ModelloItem).ToList
+            If modelli.Count > 0 Then
+                Dim btemp As P_Allestimento = dg2.GetBindingExpression(ItemsControl.ItemsSourceProperty).DataItem
+                If isSoloOriginali Then
+                    btemp.GetData_A4VehicleSemplifiedAI(sManuID, modelli)
+                Else
+                    Dim ltemp As New List(Of A4Library.A4VehiclesByIds)
+                    For Each m As P_ModelloItem In modelli
+                        ltemp.AddRange(veicoliDelModello(m.ModId))
+                    Next
+                    btemp.GetData_A4VehicleIdsByMotor2(ltemp)
+                End If
+            End If
+        Catch ex As Exception
+        End Try
+        Me.Cursor = Cursors.Arrow
+        e.Handled = True
     End Sub
 #End Region
 

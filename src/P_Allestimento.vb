@@ -62,8 +62,8 @@ Public Class P_Allestimento
     End Sub
 
     ''' <summary>
-    ''' Trims found by engine code. They can belong to several models, so each row carries its model
-    ''' and shows it before the trim name.
+    ''' Trims found by engine code, or of the models compared (CONFRONTA). They can belong to several
+    ''' models, so each row carries its model and shows it before the trim name.
     ''' </summary>
     Public Sub GetData_A4VehicleIdsByMotor2(l As List(Of A4Library.A4VehiclesByIds))
         Try
@@ -77,26 +77,46 @@ Public Class P_Allestimento
     ''' </summary>
     Public Sub GetData_A4VehicleSemplifiedAI(manuId As String, modId As String)
         Try
-            Dim p As New A4Library.Originals.Eurotax.ParamEurotaxByMakeAndModel
-            p.MakeCode = manuId
-            p.ModelCode = modId
-            Dim tipi() As net.telvodorsrl.functions.A4EurotaxModelType = A4Library.Originals.Eurotax.EurotaxFunctions.GetEurotaxModelTypesByMakeModels(p)
-            Dim righe As New List(Of P_AllestimentoItem)
-            If tipi IsNot Nothing Then righe.AddRange(From t In tipi Select getVeicolo(t))
-            carica(righe)
+            carica(righeEurotax(manuId, modId, Nothing))
         Catch ex As Exception
         End Try
     End Sub
 
     ''' <summary>
-    ''' One Eurotax trim as a row. The body text fills the engine-code field, as in the rest of
-    ''' originals mode, and the row carries no model.
+    ''' Eurotax trims of the models compared (CONFRONTA, originals mode): each row carries its model
+    ''' and shows it before the trim name.
     ''' </summary>
-    Public Shared Function getVeicolo(v As net.telvodorsrl.functions.A4EurotaxModelType) As P_AllestimentoItem
+    Public Sub GetData_A4VehicleSemplifiedAI(manuId As String, modelli As List(Of P_ModelloItem))
+        Try
+            Dim righe As New List(Of P_AllestimentoItem)
+            For Each m As P_ModelloItem In modelli
+                righe.AddRange(righeEurotax(manuId, m.ModId, m))
+            Next
+            carica(righe)
+        Catch ex As Exception
+        End Try
+    End Sub
+
+    Private Shared Function righeEurotax(manuId As String, modId As String, modello As P_ModelloItem) As List(Of P_AllestimentoItem)
+        Dim p As New A4Library.Originals.Eurotax.ParamEurotaxByMakeAndModel
+        p.MakeCode = manuId
+        p.ModelCode = modId
+        Dim tipi() As net.telvodorsrl.functions.A4EurotaxModelType = A4Library.Originals.Eurotax.EurotaxFunctions.GetEurotaxModelTypesByMakeModels(p)
+        Dim righe As New List(Of P_AllestimentoItem)
+        If tipi IsNot Nothing Then righe.AddRange(From t In tipi Select getVeicolo(t, modello))
+        Return righe
+    End Function
+
+    ''' <summary>
+    ''' One Eurotax trim as a row. Its id is the national vehicle code, as for a vehicle opened by a
+    ''' host (valorizzaVeicolo). The body text fills the engine-code field, as in the rest of
+    ''' originals mode. The row carries the model given, if any, and shows it before the trim name.
+    ''' </summary>
+    Public Shared Function getVeicolo(v As net.telvodorsrl.functions.A4EurotaxModelType, Optional modello As P_ModelloItem = Nothing) As P_AllestimentoItem
         Dim nome As String = If(v.TypeDescription Is Nothing, "", v.TypeDescription.Trim)
         Return New P_AllestimentoItem(String.Empty,
-                                      v.Id,
-                                      nome,
+                                      If(v.NationalVehicleCode Is Nothing, "", v.NationalVehicleCode.Trim),
+                                      If(modello Is Nothing, nome, modello.Modello & " " & nome),
                                       v.PowerKw,
                                       v.PowerHp,
                                       v.Capacity,
@@ -104,8 +124,8 @@ Public Class P_Allestimento
                                       v.DateFrom,
                                       v.DateTo,
                                       nome,
-                                      "",
-                                      "",
+                                      If(modello Is Nothing, "", modello.ModId),
+                                      If(modello Is Nothing, "", modello.Modello),
                                       v.TechnicalCapacity,
                                       v.CatalyticConverter,
                                       Nothing,

@@ -281,7 +281,6 @@ Namespace net.telvodorsrl.functions
     End Class
 
     Public Class A4EurotaxModelType
-        Public Property Id As String
         Public Property TypeDescription As String
         Public Property Body As String
         Public Property NationalVehicleCode As String
