@@ -17,9 +17,9 @@ Partial Public NotInheritable Class Clerk_Parts_Main
     ''' Loads the articles of the chosen parts group into articoli and opens their tab. a is the chosen
     ''' leaf of tvCatRicambi, or the tree's root (node 0) when the group of lbPartsMain is loaded
     ''' directly: then the group is lAssemblyGroupNodeId. The articles come from the catalogue, or in
-    ''' originals mode from the vehicle's original-equipment tree (m.e). No call gives the vehicle's
-    ''' Eurotax national codes, so P_Ricambi.AddData gets none and adds no Eurotax parts. x and y are
-    ''' not used.
+    ''' originals mode from the vehicle's original-equipment tree (m.e): there the vehicle's id is its
+    ''' Eurotax national code, which P_Ricambi.AddData takes for the original-equipment parts. x and y
+    ''' are not used.
     ''' </summary>
     Private Sub valorizzaArticoli(ByVal a As P_AlberoRicambi, ByVal m As P_MainParts, ByVal x As Object, ByVal y As Object)
         lAssemblyGroupNodeIdTree = If(a.AssemblyGroupNodeId > 0, a.AssemblyGroupNodeId, lAssemblyGroupNodeId)
@@ -47,7 +47,9 @@ Partial Public NotInheritable Class Clerk_Parts_Main
         Dim p As P_Ricambi = articoli.ricambi
         p.RicambiList.Clear()
         ' AddData needs at least one article.
-        If l.Count > 0 Then p.AddData(l, sCarID, sManuID, sManuName, Nothing)
+        Dim enc() As net.telvodorsrl.functions.EurotaxNationalCodes = Nothing
+        If isSoloOriginali Then enc = {New net.telvodorsrl.functions.EurotaxNationalCodes With {.NationalVehicleCode = sCarID}}
+        If l.Count > 0 Then p.AddData(l, sCarID, sManuID, sManuName, enc)
         If p.RicambiList.Count = 0 Then
             MessageBox.Show("Nessun articolo trovato!", CP_Const.sNomeApp)
         Else
@@ -55,6 +57,44 @@ Partial Public NotInheritable Class Clerk_Parts_Main
             tcPrinc.SelectedItem = tiArticoli
         End If
     End Sub
+
+    ''' <summary>
+    ''' A catalogue article opened in articoli with only its blank row: the catalogue's articles of its
+    ''' brand and generic article for the vehicle replace that row, with the article's labour time,
+    ''' and those already in the cart are marked.
+    ''' </summary>
+    Private Sub caricaRigheArticolo(ByVal item As P_RicambiItem) Handles articoli.articoloAperto
+        Me.Cursor = CP_Const.curClock
+        Try
+            Dim pa As New A4Library.ParamArticlesByGenericArticleBrand6
+            pa.LinkingTargetId = sCarID
+            pa.LinkingTargetType = clCarType.LinkedTargetType
+            pa.GenericArticleId = item.GenericArticleId
+            pa.BrandNo = CLng(item.BrandNo)
+            Call CF.setExternalIP()
+            Dim righe As List(Of P_RicambiDettaglio) = (From a In tds.GetArticlesByGenericArticleBrand6(pa) Select rigaArticolo(a, item.tempario)).ToList
+            item.RicambiItemListCB = New ObservableCollection(Of P_RicambiDettaglio)(righe)
+            item.RicambiItemList.Clear()
+            For Each d As P_RicambiDettaglio In righe.OrderBy(Function(r) r.articleName).ThenBy(Function(r) r.articleNumber)
+                item.RicambiItemList.Add(d)
+            Next
+            controllaSeInCarrelloTV()
+        Catch ex As Exception
+            MessageBox.Show(sMessaggioServizio, CP_Const.sNomeApp)
+        End Try
+        Me.Cursor = Cursors.Arrow
+    End Sub
+
+    ''' <summary>
+    ''' One catalogue article as a detail row: its traffic light from its state (CP_Const.articleStates,
+    ''' none for a state not listed there), its criteria one "name = value" per line.
+    ''' </summary>
+    Private Shared Function rigaArticolo(ByVal a As A4Library.A4Articles6, ByVal tempario As String) As P_RicambiDettaglio
+        Dim semaforo As String = If(CP_Const.articleStates.ContainsKey(a.ArticleState), CP_Const.articleStates(a.ArticleState), "")
+        Dim criteri As String = ""
+        If a.Criteria IsNot Nothing Then criteri = String.Join(Environment.NewLine, From c In a.Criteria Select c.CriteriaName & " = " & c.CriteriaValue)
+        Return New P_RicambiDettaglio(a.ArticleStateName, semaforo, a.Image, criteri, a.Price, tempario, a.ArticleName, 0, 0, a.ArticleNumber, "")
+    End Function
 
     ''' <summary>
     ''' The binoculars of an article row: its comparatives, the articles with the same code, through
@@ -173,7 +213,8 @@ Partial Public NotInheritable Class Clerk_Parts_Main
 
     ''' <summary>
     ''' "CARRELLI RICAMBI TMP": a free row, for what the catalogue does not hold, asked in
-    ''' PopCarrelloLibera, goes into the cart, which is then shown. An empty quantity is 1.
+    ''' PopCarrelloLibera, goes into the cart, which is then shown. An empty quantity is 1; the time
+    ''' goes in the cart's form "h:mm 1:30", as the window shows it.
     ''' </summary>
     Private Sub BTN_ClerkPartsClient2Carrello_Click(sender As Object, e As RoutedEventArgs)
         Dim pl As New PopCarrelloLibera
@@ -184,7 +225,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
             If pl.tQuantita.Text.Trim <> "" Then Double.TryParse(pl.tQuantita.Text, q)
             Dim prezzo As Double = 0
             Double.TryParse(pl.tPrezzo.Text, prezzo)
-            carrello.AddData(New P_RicambiCarrelloItem("", pl.tCodice.Text.Trim, pl.tDescrizione.Text.Trim, q, prezzo, pl.tTempo.Text.Trim))
+            carrello.AddData(New P_RicambiCarrelloItem("", pl.tCodice.Text.Trim, pl.tDescrizione.Text.Trim, q, prezzo, pl.tTempoSessantesimi.Text))
         End If
         GridPrincipale.Opacity = 1
         GoToCarrello_Click(sender, e)
@@ -243,22 +284,32 @@ Partial Public NotInheritable Class Clerk_Parts_Main
     End Sub
 
     ''' <summary>
-    ''' Shows in ricercaArt the rows of the articles loaded in articoli whose code holds the one in
-    ''' tCercaParts, letters and digits only ("0 986-452" finds "0986452041"): A4Library has no search
-    ''' by code. A missing code or no result is told in lAvvisiParts, as bCerca_Click does.
+    ''' Shows in ricercaArt the catalogue's articles whose number is the one in tCercaParts, letters and
+    ''' digits only ("0 986-452" asks "0986452"), in every brand and whatever the vehicle: a row per
+    ''' brand and generic article with its detail rows, built as those of caricaRigheArticolo. In
+    ''' originals mode the number is an original (OE) one. A missing code or no result is told in
+    ''' lAvvisiParts, as bCerca_Click does.
     ''' </summary>
     Private Sub cercaParts()
         Dim sCodice As String = soloLettereCifre(tCercaParts.Text)
         Dim trovati As New List(Of P_RicambiItem)
         If sCodice <> "" Then
-            For Each r As P_RicambiItem In articoli.ricambi.RicambiList
-                Dim righe = r.RicambiItemList.Where(Function(d) soloLettereCifre(d.articleNumber).Contains(sCodice)).ToList
-                If righe.Count > 0 Then
-                    Dim t As New P_RicambiItem(r.img, r.ArticleNormName, r.BrandName, r.BrandNo, r.GenericArticleId, r.tempario, r.isOE)
-                    t.RicambiItemList = New ObservableCollection(Of P_RicambiDettaglio)(righe)
+            Me.Cursor = CP_Const.curClock
+            Try
+                Dim pa As New A4Library.ParamArticlesByNumber6
+                pa.ArticleNumber = sCodice
+                pa.OENumber = isSoloOriginali
+                Call CF.setExternalIP()
+                For Each g As IGrouping(Of String, A4Library.A4Articles6) In tds.GetArticlesByNumber6(pa).GroupBy(Function(a) a.BrandNo & "/" & a.GenericArticleId)
+                    Dim a0 As A4Library.A4Articles6 = g.First
+                    Dim t As New P_RicambiItem(CF.getImgPartBrand(a0.BrandNo), a0.ArticleNormName, a0.BrandName, a0.BrandNo.ToString, a0.GenericArticleId, "", isSoloOriginali)
+                    t.RicambiItemList = New ObservableCollection(Of P_RicambiDettaglio)(From a In g Select d = rigaArticolo(a, "") Order By d.articleName, d.articleNumber)
                     trovati.Add(t)
-                End If
-            Next
+                Next
+            Catch ex As Exception
+                MessageBox.Show(sMessaggioServizio, CP_Const.sNomeApp)
+            End Try
+            Me.Cursor = Cursors.Arrow
         End If
         ricercaArt.ricambi.RefreshData(trovati)
         If trovati.Count = 0 Then

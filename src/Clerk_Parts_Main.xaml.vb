@@ -133,6 +133,8 @@ Partial Public NotInheritable Class Clerk_Parts_Main
         ' up resources.
         CF.ensureApplicationResources()
         CP_Const.sNomeApp = Me.FindResource("resAppName").ToString
+        ' Bindings format numbers in the current culture, as the cart parses what is typed.
+        Language = System.Windows.Markup.XmlLanguage.GetLanguage(Globalization.CultureInfo.CurrentCulture.IetfLanguageTag)
 
         InitializeComponent()
 
@@ -369,6 +371,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
     Public Sub New()
 
         Try
+            Language = System.Windows.Markup.XmlLanguage.GetLanguage(Globalization.CultureInfo.CurrentCulture.IetfLanguageTag)
             InitializeComponent()
             CP_Const.sNomeApp = Me.FindResource("resAppName").ToString
 

@@ -9,7 +9,7 @@ Public Class PopCarrelloLibera
     Public Sub New()
 
         ' These handlers attach to events on TextBoxTemparioText and TextBoxQuantitaText, not on
-        ' this window's boxes, so chiudi must detach them.
+        ' this window's boxes, so Me_Closed detaches them however the window closes.
         AddHandler TextBoxTemparioText.temparioChanged, AddressOf aggiornaTempoPrezzo
         AddHandler TextBoxQuantitaText.quantitaChanged, AddressOf aggiornaTotale
 
@@ -54,6 +54,10 @@ Public Class PopCarrelloLibera
             End If
             aggiornaTotaleSecondaParte()
         End If
+    End Sub
+
+    Private Sub tQuantita_TextChanged(sender As Object, e As TextChangedEventArgs) Handles tQuantita.TextChanged
+        aggiornaTotale(tQuantita.Text, tQuantita)
     End Sub
 
     Private Sub aggiornaTotale(s As String, source As TextBox)
@@ -111,18 +115,21 @@ Public Class PopCarrelloLibera
         e.Handled = True
     End Sub
     Private Sub Ok()
-        If cbTempoInDescrizione.IsChecked AndAlso tDescrizione.Text.Trim <> "" Then
-            ' Only the literal " - h:mm" is appended, and only to a non-empty description.
-            tDescrizione.Text &= " - h:mm"
+        If cbTempoInDescrizione.IsChecked AndAlso tDescrizione.Text.Trim <> "" AndAlso tTempoSessantesimi.Text <> "" Then
+            ' The time as the cart keeps it, e.g. " - h:mm 1:30", and only on a non-empty description.
+            tDescrizione.Text &= " - " & tTempoSessantesimi.Text
         End If
         Me.DialogResult = True
     End Sub
 
     Private Sub chiudi()
-        RemoveHandler TextBoxTemparioText.temparioChanged, AddressOf aggiornaTempoPrezzo
-        RemoveHandler TextBoxQuantitaText.quantitaChanged, AddressOf aggiornaTotale
         Me.Close()
 
+    End Sub
+
+    Private Sub Me_Closed(sender As Object, e As EventArgs) Handles Me.Closed
+        RemoveHandler TextBoxTemparioText.temparioChanged, AddressOf aggiornaTempoPrezzo
+        RemoveHandler TextBoxQuantitaText.quantitaChanged, AddressOf aggiornaTotale
     End Sub
 
     Public Event PropertyChanged As PropertyChangedEventHandler Implements INotifyPropertyChanged.PropertyChanged

@@ -14,6 +14,20 @@ Public Class uc_articoli
     ''' </summary>
     Public Shared Event controllaCarrelloTV()
 
+    ''' <summary>
+    ''' Raised when a catalogue article is opened while it holds only its blank row (P_Ricambi.AddData),
+    ''' so that the main window loads its rows.
+    ''' </summary>
+    Public Event articoloAperto(ByVal item As P_RicambiItem)
+
+    Private Sub tvArt_Expanded(sender As Object, e As RoutedEventArgs)
+        Dim r As P_RicambiItem = TryCast(CType(e.OriginalSource, FrameworkElement).DataContext, P_RicambiItem)
+        If r IsNot Nothing AndAlso Not r.isOE AndAlso r.RicambiItemList.Count = 1 AndAlso r.RicambiItemList(0).articleNumber = "" Then
+            RaiseEvent articoloAperto(r)
+        End If
+        e.Handled = True
+    End Sub
+
     Private Sub Me_IsVisibleChanged(sender As Object, e As DependencyPropertyChangedEventArgs) Handles Me.IsVisibleChanged
         If IsVisible Then RaiseEvent controllaCarrelloTV()
     End Sub

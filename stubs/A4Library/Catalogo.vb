@@ -48,6 +48,14 @@ Namespace A4Library
             Return New List(Of A4GenericArticlesByManufacturer6)
         End Function
 
+        Public Function GetArticlesByGenericArticleBrand6(p As ParamArticlesByGenericArticleBrand6) As List(Of A4Articles6)
+            Return New List(Of A4Articles6)
+        End Function
+
+        Public Function GetArticlesByNumber6(p As ParamArticlesByNumber6) As List(Of A4Articles6)
+            Return New List(Of A4Articles6)
+        End Function
+
         Public Function GetMotorsByCarTypeManuIdTerm2(p As ParamMotorsByCarTypeManuIdTerm) As List(Of A4MotorsByCarTypeManuIdTerm)
             Return New List(Of A4MotorsByCarTypeManuIdTerm)
         End Function
@@ -196,6 +204,41 @@ Namespace A4Library
         Public Property AssemblyGroupNodeId As Long
     End Class
 
+    ' The articles of one brand and generic article for a vehicle.
+    Public Class ParamArticlesByGenericArticleBrand6
+        Public Property LinkingTargetId As Long
+        Public Property LinkingTargetType As String
+        Public Property GenericArticleId As Long
+        Public Property BrandNo As Long
+    End Class
+
+    ' The articles whose number is ArticleNumber, in every brand; OENumber: an original (OE) number.
+    Public Class ParamArticlesByNumber6
+        Public Property ArticleNumber As String
+        Public Property OENumber As Boolean
+    End Class
+
+    ' One article of GetArticlesByGenericArticleBrand6 and GetArticlesByNumber6. Price as the service
+    ' writes it; ArticleState is a code of the program's CP_Const.articleStates.
+    Public Class A4Articles6
+        Public Property GenericArticleId As Long
+        Public Property ArticleNormName As String
+        Public Property BrandName As String
+        Public Property BrandNo As Long
+        Public Property ArticleNumber As String
+        Public Property ArticleName As String
+        Public Property Price As String
+        Public Property Image As String
+        Public Property ArticleState As Long
+        Public Property ArticleStateName As String
+        Public Property Criteria As A4ArticleCriteria()
+    End Class
+
+    Public Class A4ArticleCriteria
+        Public Property CriteriaName As String
+        Public Property CriteriaValue As String
+    End Class
+
     Public Class ParamMotorsByCarTypeManuIdTerm
         Public Property CarType As String
         Public Property CountriesCarSelection As String
@@ -267,6 +310,7 @@ End Namespace
 Namespace net.telvodorsrl.functions
 
     Public Class EurotaxNationalCodes
+        Public Property NationalVehicleCode As String
     End Class
 
     Public Class A4EurotaxBrand

@@ -153,6 +153,36 @@ Public Class LogicTests
         Assert.Equal(1, avvisi)
     End Sub
 
+    ' Originals-mode brands: a Eurotax brand is crossed to the brand of table P_MarcheBase that has
+    ' its name (case and outer spaces aside), under its make code; a brand the table lacks is left out.
+    <Fact>
+    Public Sub EurotaxBrandsCrossedByNameToTableBrands()
+        Dim marche As New Dictionary(Of String, String) From {{"ALFA ROMEO", "AI_021"}}
+        CF.incrociaMarcheEurotax({New net.telvodorsrl.functions.A4EurotaxBrand With {.MakeCode = " 021 ", .MakeDescription = " Alfa Romeo "},
+                                  New net.telvodorsrl.functions.A4EurotaxBrand With {.MakeCode = "099", .MakeDescription = "Tata"}}, marche)
+        Try
+            Assert.Equal({"021"}, CF.lCrossMarcheEurotaxTecdocAI.Keys)
+            Assert.Equal({"AI_021", "Alfa Romeo"}, CF.lCrossMarcheEurotaxTecdocAI("021"))
+        Finally
+            CF.lCrossMarcheEurotaxTecdocAI.Clear()
+        End Try
+    End Sub
+
+    ' Originals-mode trims: a trim's id is its national vehicle code, the id a host opens the vehicle
+    ' with; compared models (CONFRONTA) put their model on each trim.
+    <Fact>
+    Public Sub EurotaxTrimIsItsNationalCodeAndCarriesComparedModel()
+        Dim tipo As New net.telvodorsrl.functions.A4EurotaxModelType With {.NationalVehicleCode = " 0012345 ", .TypeDescription = "1.6 TDI"}
+        Dim solo As P_AllestimentoItem = P_Allestimento.getVeicolo(tipo)
+        Assert.Equal("0012345", solo.B_CarId)
+        Assert.Equal("", solo.ModId)
+
+        Dim confrontato As P_AllestimentoItem = P_Allestimento.getVeicolo(tipo, New P_ModelloItem("7", "Golf", ""))
+        Assert.Equal("7", confrontato.ModId)
+        Assert.Equal("Golf 1.6 TDI", confrontato.C_Denominazione)
+        Assert.Equal("1.6 TDI", confrontato.Allestimento)
+    End Sub
+
     ' Cart: a labour time in hundredths of an hour is shown in sixtieths.
     <Fact>
     Public Sub LabourTimeInSixtieths()
