@@ -171,11 +171,12 @@ Module CF
 #Region "Risorse"
     ''' <summary>
     ''' For windows opened by a host program: creates the program's Application when there is none
-    ''' and merges the shared resource dictionary into it once.
+    ''' and merges the shared resource dictionary into it once. That Application ends only on an
+    ''' explicit Shutdown, so the host can open the windows again after closing them.
     ''' </summary>
     Friend Sub ensureApplicationResources()
         If System.Windows.Application.Current Is Nothing Then
-            Dim app As New Application()
+            Dim app As New Application() With {.ShutdownMode = ShutdownMode.OnExplicitShutdown}
         End If
         If System.Windows.Application.Current.TryFindResource("resAppName") Is Nothing Then
             Dim rd As New ResourceDictionary()

@@ -302,7 +302,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
                     rTipo.Visibility = Visibility.Hidden
 
                     bdMarche.Margin = New Thickness(bdMarche.Margin.Left, 15, bdMarche.Margin.Right, bdMarche.Margin.Bottom)
-                    gMarche.Margin = New Thickness(gMarche.Margin.Left, 22, gMarche.Margin.Right, gMarche.Margin.Bottom - 35)
+                    gMarche.Margin = New Thickness(gMarche.Margin.Left, 22, gMarche.Margin.Right, -35)
 
                     tcMarche.Visibility = Visibility.Hidden
                     iElCompleto.Source = New System.Windows.Media.Imaging.BitmapImage(New Uri("pack://application:,,,/CP_Resources;component/Immagini/NOLOGO.png", UriKind.Absolute))
@@ -477,7 +477,9 @@ Partial Public NotInheritable Class Clerk_Parts_Main
 
             Dim cpTemp As TextBlock = dgCell.Content
             Dim sIdVeicolo As String = cpTemp.Text.ToString.Trim
-            dettagliVeicolo(sIdVeicolo)
+            ' A compared trim carries its own model, which the originals look-up needs.
+            Dim riga As P_AllestimentoItem = TryCast(dgr.Item, P_AllestimentoItem)
+            dettagliVeicolo(sIdVeicolo, If(riga Is Nothing, "", riga.ModId))
         End If
         e.Handled = True
     End Sub
@@ -487,13 +489,13 @@ Partial Public NotInheritable Class Clerk_Parts_Main
         e.Handled = True
     End Sub
 
-    Private Sub dettagliVeicolo(id As String)
+    Private Sub dettagliVeicolo(id As String, Optional modId As String = "")
         Me.Cursor = CP_Const.curClock
         Try
             If isSoloOriginali Then
                 Dim pe As New A4Library.Originals.Eurotax.ParamEurotaxByMakeAndModel
                 pe.MakeCode = sManuID
-                pe.ModelCode = sModId
+                pe.ModelCode = If(modId = "", sModId, modId)
 
                 Dim itemsT As net.telvodorsrl.functions.A4EurotaxModelType() = A4Library.Originals.Eurotax.EurotaxFunctions.GetEurotaxModelTypesByMakeModels(pe)
                 If itemsT IsNot Nothing AndAlso itemsT.Count > 0 Then
@@ -502,7 +504,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
                         Dim b1 As P_AllestimentoItem = P_Allestimento.getVeicolo(selVei)
 
                         GridPrincipale.Opacity = 0.5
-                        Dim pd As New PopDettagli(Nothing, CF.getImgBrandWithReturnAI(sManuID, ""), b1, New String() {sManuName, sModName, sCarName, id})
+                        Dim pd As New PopDettagli(Nothing, CF.getImgBrandWithReturnAI(sManuID, ""), b1, New String() {sManuName, sModName, If(selVei.TypeDescription Is Nothing, "", selVei.TypeDescription.Trim), id})
                         pd.Owner = Me
                         pd.ShowDialog()
                         GridPrincipale.Opacity = 1

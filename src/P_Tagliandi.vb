@@ -30,13 +30,14 @@ Public Class P_Tagliandi
 
     ''' <summary>
     ''' Replaces the nodes with the schedules of description header i of m. With catalogue data a
-    ''' schedule that has parts comes with the "+" child node, and gets id "#".
+    ''' schedule that has parts comes with the "+" child node, and gets id "#"; any other schedule
+    ''' takes its own text as id, as the children of a "#" schedule do.
     ''' </summary>
     Public Sub addData(ByVal m As net.telvodorsrl.ServiceScheduledTree.SCTreeXMLNodes, ByVal i As Integer)
         _TagliandiList.Clear()
         For Each p As net.telvodorsrl.ServiceScheduledTree.AutoDataScheduledParentNode In m.ScheduledNodeByOperationTypes(0).ScheduledDescriptionHeader(i).ScheduledParentNodes
             Dim bFigli As Boolean = Clerk_Parts_Main.bTagliandiWDB AndAlso p.ScheduledChildNodes IsNot Nothing AndAlso p.ScheduledChildNodes.Length > 0
-            _TagliandiList.Add(New P_Tagliandi With {.id = If(bFigli, "#", ""),
+            _TagliandiList.Add(New P_Tagliandi With {.id = If(bFigli, "#", p.Description),
                                                      .desc = p.Description,
                                                      .linkId = p.LINKID,
                                                      .opSeq = p.OperationSeq})

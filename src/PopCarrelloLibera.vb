@@ -56,10 +56,6 @@ Public Class PopCarrelloLibera
         End If
     End Sub
 
-    Private Sub tQuantita_TextChanged(sender As Object, e As TextChangedEventArgs) Handles tQuantita.TextChanged
-        aggiornaTotale(tQuantita.Text, tQuantita)
-    End Sub
-
     Private Sub aggiornaTotale(s As String, source As TextBox)
         If s.Length > 0 Then
             ' On failed parsing TryParse sets quantita to 0, so the total drops to zero.
