@@ -579,7 +579,10 @@ Public Class ClassCrypt
         End Try
     End Function
 
-    Friend Shared Function APICall(urlResource As String) As String
+    ''' <summary>
+    ''' On a gateway timeout the token is renewed and the call is made once more.
+    ''' </summary>
+    Friend Shared Function APICall(urlResource As String, Optional bRiprova As Boolean = True) As String
         Try
             If tokenWDB <> "" Then
                 Dim request As WebRequest = WebRequest.Create(BASEURL + "/" + tokenWDB + "/" + urlResource)
@@ -591,9 +594,9 @@ Public Class ClassCrypt
             End If
         Catch ex As WebException
             Dim httpresponse As HttpWebResponse = CType(ex.Response, HttpWebResponse)
-            If httpresponse IsNot Nothing AndAlso httpresponse.StatusCode = HttpStatusCode.GatewayTimeout Then
+            If bRiprova AndAlso httpresponse IsNot Nothing AndAlso httpresponse.StatusCode = HttpStatusCode.GatewayTimeout Then
                 _tokenWDB = GetToken()
-                Return APICall(urlResource)
+                Return APICall(urlResource, False)
             Else
                 Return ""
             End If

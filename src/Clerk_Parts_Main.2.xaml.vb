@@ -160,7 +160,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
                 gNascondiRichiami.Visibility = Visibility.Collapsed
             End If
         Catch ex As Exception
-
+            MessageBox.Show(ex.Message, CP_Const.sNomeApp)
         Finally
             rm.ReleaseAllResources()
             rm = Nothing
@@ -269,7 +269,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
 
             SvuotaGrid()
         Catch ex As Exception
-
+            MessageBox.Show(sMessaggioServizio, CP_Const.sNomeApp)
         End Try
         Me.Cursor = Cursors.Arrow
         e.Handled = True
@@ -340,6 +340,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
                 SvuotaGrid()
             End If
         Catch ex As Exception
+            MessageBox.Show(sMessaggioServizio, CP_Const.sNomeApp)
         End Try
         Me.Cursor = Cursors.Arrow
     End Sub
@@ -383,6 +384,8 @@ Partial Public NotInheritable Class Clerk_Parts_Main
             End If
         Catch ex As Exception
             Dim st As String = ""
+            lbMarche.Cursor = Cursors.Arrow
+            MessageBox.Show(sMessaggioServizio, CP_Const.sNomeApp)
         End Try
         Me.Cursor = Cursors.Arrow
         e.Handled = True
@@ -419,6 +422,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
                 End If
             End If
         Catch ex As Exception
+            MessageBox.Show(sMessaggioServizio, CP_Const.sNomeApp)
         End Try
         Me.Cursor = Cursors.Arrow
         e.Handled = True
@@ -529,7 +533,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
                 s1.Wheelbases = False
                 CF.setExternalIP()
                 Dim vs1 As List(Of A4Library.A4VehiclesByIds) = tds.GetVehicleByIds3(s1)
-                If vs1 IsNot Nothing Then
+                If vs1 IsNot Nothing AndAlso vs1.Count > 0 Then
                     Dim b1 As A4Library.A4VehiclesByIds = vs1(0)
 
                     GridPrincipale.Opacity = 0.5
@@ -543,7 +547,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
 
 
         Catch ex As Exception
-
+            MessageBox.Show(sMessaggioServizio, CP_Const.sNomeApp)
         End Try
         Me.Cursor = Cursors.Arrow
     End Sub

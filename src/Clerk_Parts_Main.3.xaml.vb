@@ -10,7 +10,8 @@ Partial Public NotInheritable Class Clerk_Parts_Main
 
     Private Sub dg2_SelectionChanged(sender As Object, e As SelectionChangedEventArgs) Handles dg2.SelectionChanged
         Me.Cursor = CP_Const.curClock
-        If dg2.Items.CurrentPosition >= 0 Then
+        ' UnselectAll below raises this event again with no added item, which is left alone.
+        If dg2.Items.CurrentPosition >= 0 AndAlso e.AddedItems.Count > 0 Then
             Dim dg As System.Windows.Controls.DataGrid = sender
             ' ContainerFromItem returns Nothing when the row has no generated container, hence the
             ' check below.
@@ -157,7 +158,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
             tcPrinc.SelectedItem = tiAlbero
             mostraButtonVeicolo()
         Catch ex As Exception
-
+            MessageBox.Show(sMessaggioServizio, CP_Const.sNomeApp)
         End Try
         Me.Cursor = Cursors.Arrow
     End Sub
@@ -299,6 +300,8 @@ Partial Public NotInheritable Class Clerk_Parts_Main
             ' same path. The clock cursor stays on until aggiornaUI resets it.
             System.Threading.Tasks.Task.Run(Sub() d.Invoke(sMess, lMotorID))
         Catch ex As Exception
+            Me.Cursor = Cursors.Arrow
+            MessageBox.Show(sMessaggioServizio, CP_Const.sNomeApp)
         End Try
         e.Handled = True
     End Sub
@@ -336,7 +339,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
                         For n As Integer = 0 To Convert.ToInt32(Math.Truncate(aVehIds.Count / 25)) Step 1
                             l.AddRange(get25vehicles(aVehIds.Skip(n * 25).Take(25).ToArray))
                         Next
-                        If l Is Nothing Then
+                        If l.Count = 0 Then
                             sMess = "nessun risultato trovato"
                         End If
                     Else
@@ -349,7 +352,8 @@ Partial Public NotInheritable Class Clerk_Parts_Main
             ' grid's Dispatcher before any control is touched.
             dg2.Dispatcher.BeginInvoke(System.Windows.Threading.DispatcherPriority.Normal, d, sMess, l)
         Catch ex As Exception
-
+            ' The failure reaches the label the same way, which also resets the cursor.
+            dg2.Dispatcher.BeginInvoke(System.Windows.Threading.DispatcherPriority.Normal, New dAggiornaUI(AddressOf aggiornaUI), sMessaggioServizio, Nothing)
         End Try
     End Sub
 
@@ -390,7 +394,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
                 Call gotoTree()
             End If
         Catch ex As Exception
-
+            MessageBox.Show(sMessaggioServizio, CP_Const.sNomeApp)
         End Try
         Me.Cursor = Cursors.Arrow
     End Sub
@@ -470,7 +474,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
                 End If
             End If
         Catch ex As Exception
-
+            MessageBox.Show(sMessaggioServizio, CP_Const.sNomeApp)
         End Try
         Me.Cursor = Cursors.Arrow
         e.Handled = True

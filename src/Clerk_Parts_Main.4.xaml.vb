@@ -239,8 +239,9 @@ Partial Public NotInheritable Class Clerk_Parts_Main
                 If Cursor Is curClock Then Cursor = Cursors.Arrow
             End If
         Catch ex As Exception
-            ' Any failure during loading ends with the arrow cursor and shows no message.
+            ' Any failure during loading ends with the arrow cursor and the service message.
             Cursor = Cursors.Arrow
+            MessageBox.Show(sMessaggioServizio, CP_Const.sNomeApp)
         End Try
 
         ' Marking the event handled stops it from bubbling to handlers on parent elements.

@@ -15,11 +15,9 @@ Partial Public Class Clerk_Parts_Main
         Dim check As Boolean = False
         Dim vDetails As A4VehiclesByIds = Nothing
 
-        sCarID = carID
-
         ' CInt runs outside any Try, so a type number that is not numeric throws here to the
-        ' caller before any request is made. sCarID has already taken the new value by then.
-        Dim carIDArray As Integer?() = {CInt(sCarID)}
+        ' caller before any request is made.
+        Dim carIDArray As Integer?() = {CInt(carID)}
 
         ' The flags ask the service for engine codes and the second detail block only. Axles,
         ' cabs, wheelbases, secondary types and terms are left out of the reply.
@@ -42,13 +40,12 @@ Partial Public Class Clerk_Parts_Main
             CF.setExternalIP()
             Dim vByIds As List(Of A4VehiclesByIds) = tds.GetVehicleByIds3(vByIdsParam)
 
-            ' Only the first returned vehicle is used. On an empty result the s-fields keep the
-            ' values of the previously loaded vehicle, because nothing here clears them.
+            ' Only the first returned vehicle is used. On an empty result the s-fields, sCarID
+            ' included, keep the values of the previously loaded vehicle.
             If (vByIds.Count > 0) Then
                 vDetails = vByIds.Item(0)
-                ' The fields are assigned one by one. If a read fails part-way, the catch swallows
-                ' it, leaving the earlier fields for the new vehicle and the later ones from the
-                ' previous vehicle.
+                ' The fields are assigned one by one. If a read fails part-way, the message below
+                ' is shown and the vehicle is not opened.
                 sManuID = vDetails.VehicleDetails.ManuId.ToString()
                 sModId = vDetails.VehicleDetails.ModId.ToString()
                 sManuName = vDetails.VehicleDetails2.ManuName
@@ -57,13 +54,15 @@ Partial Public Class Clerk_Parts_Main
                 ' The engine codes are reduced to one string by CF.getMotorCode before storing.
                 sMotorCodes = CF.getMotorCode(vDetails.MotorCodes)
                 sPotenza = String.Format("{0} CV - {1} KW", vDetails.VehicleDetails2.PowerHP, vDetails.VehicleDetails2.PowerKW)
+                sCarID = carID
                 check = True
             End If
         Catch ex As Exception
+            System.Windows.MessageBox.Show(sMessaggioServizio, CP_Const.sNomeApp)
         End Try
 
-        ' The worker starts whether or not the lookup succeeded, since the Try above swallows
-        ' every failure.
+        ' The worker starts whether or not the lookup succeeded; it opens the vehicle only when
+        ' it did.
         Try
             Dim worker As BackgroundWorker = New BackgroundWorker()
 

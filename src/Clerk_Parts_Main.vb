@@ -136,6 +136,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
             End Select
         Catch ex As Exception
             Dim msg As String = ""
+            MessageBox.Show(sMessaggioServizio, CP_Const.sNomeApp)
         End Try
         ' This line is reached after both success and a caught failure, so the wait cursor is
         ' always restored.

@@ -292,7 +292,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
                             ' Appends the manufacturer code in brackets after two spaces, e.g.
                             ' "Golf" and "1K" give "Golf  [1K]". It is omitted when the code is
                             ' empty.
-                            sModName = If(singleMod.ModelDescription Is Nothing, "", singleMod.ModelDescription.Trim) & If(singleMod.ManufacturerCode IsNot Nothing AndAlso singleMod.ManufacturerCode.Trim <> "", "  [" & singleMod.ManufacturerCode.Trim & "]", "")
+                            If singleMod IsNot Nothing Then sModName = If(singleMod.ModelDescription Is Nothing, "", singleMod.ModelDescription.Trim) & If(singleMod.ManufacturerCode IsNot Nothing AndAlso singleMod.ManufacturerCode.Trim <> "", "  [" & singleMod.ManufacturerCode.Trim & "]", "")
                             Dim mmt_param As New A4Library.Originals.Eurotax.ParamEurotaxByMakeAndModel
                             mmt_param.MakeCode = sManuID
                             mmt_param.ModelCode = sModId
@@ -357,7 +357,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
             End If
 
         Catch ex As Exception
-
+            MessageBox.Show(sMessaggioServizio, CP_Const.sNomeApp)
         End Try
 
     End Sub

@@ -16,13 +16,12 @@ Module ModConfigXML
 
             If TIPO = GlobalIOMode.Output Then
                 intermedia(Esito, TIPO)
-                XMLSerialize(True)
+                If Not XMLSerialize(True) Then Esito += 1
             Else
                 If ClassCrypt.IsFileBase64(CP_Const.sPathConfig) Then
                     XMLDeserialize(True)
                 Else
-                    XMLDeserialize(False)
-                    XMLSerialize(True)
+                    If XMLDeserialize(False) Then XMLSerialize(True)
                 End If
                 intermedia(Esito, TIPO)
             End If
@@ -51,7 +50,7 @@ Module ModConfigXML
             Dim DatiUtenti As XMLConfSet = New XMLConfSet
             If TIPO = GlobalIOMode.Input Then
                 If Not XMLConfSet_Array Is Nothing Then
-                    For i As Integer = 0 To XMLConfSet_Array.Length
+                    For i As Integer = 0 To XMLConfSet_Array.Length - 1
                         XMLConfSet_Index = i
                         If XMLConfSet_Array(XMLConfSet_Index).FieldName.ToUpper = FIELDNAME.ToUpper Then
                             DatiUtenti = XMLConfSet_Array(XMLConfSet_Index)
@@ -105,6 +104,7 @@ Module ModConfigXML
                         returnValue = serializer.Deserialize(fs)
                     End If
                 Catch ex As Exception
+                    Return False
                 End Try
                 serializer = Nothing
                 XMLConfSet_Array = CType(returnValue, XMLConfSet())

@@ -216,7 +216,7 @@ Public Class P_Ricambi
                                     ' Other distinct parts in this slot that share the same
                                     ' production period.
                                     Dim vv3 = From t In ricambiEurotechList_groupPeriodo Where t.periodo_produzione_OE = sPeriodo AndAlso Not (t.Partnumber = sPart AndAlso t.Price = sPrezzo AndAlso t.tempario = sTempo) Select t
-                                    If vv3 IsNot Nothing OrElse vv3.Count = 0 Then
+                                    If vv3 Is Nothing OrElse vv3.Count = 0 Then
                                         Dim pItem As New A4PartsEurotaxByTecdocD
                                         pItem.Grouptext = gp.Grouptext
                                         pItem.Mastertext = gp.Mastertext
@@ -269,7 +269,7 @@ Public Class P_Ricambi
                                     For Each iv In vv2
                                         Dim sAllestimento As String = iv.allestimento_OE
                                         Dim vv3 = From t In ricambiEurotechList_groupAllest Where t.allestimento_OE = sAllestimento AndAlso Not (t.Partnumber = sPart AndAlso t.Price = sPrezzo AndAlso t.tempario = sTempo) Select t
-                                        If vv3 IsNot Nothing OrElse vv3.Count = 0 Then
+                                        If vv3 Is Nothing OrElse vv3.Count = 0 Then
                                             Dim pItem As New A4PartsEurotaxByTecdocD
                                             pItem.Grouptext = gp.Grouptext
                                             pItem.Mastertext = gp.Mastertext
@@ -296,7 +296,7 @@ Public Class P_Ricambi
                                         pItem.Side = gp.Side
                                         pItem.SubGrouptext = gp.SubGrouptext
                                         pItem.GenericArticle = gp.GenericArticle
-                                        pItem.periodo_produzione_OE = vv2(0).allestimento_OE
+                                        pItem.allestimento_OE = vv2(0).allestimento_OE
                                         pItem.mostra_info_aggiuntive = True
                                         ricambiEurotechListPronti2.Add(pItem)
                                         totProntiSenzaAllestimento += 1
@@ -491,7 +491,7 @@ Public Class P_Ricambi
             ' brand, then by generic article id.
             If Clerk_Parts_Main.isSoloOriginali = False Then
                 Dim ord As System.Linq.IOrderedEnumerable(Of A4GenericArticlesByManufacturer6D) = From c In newList Order By c.BrandName, c.GenericArticleId
-                If ord.ElementAtOrDefault(0).BrandNo > 0 Then
+                If ord.Any AndAlso ord.ElementAtOrDefault(0).BrandNo > 0 Then
                     For Each c In ord
                         Dim rr As New ObjectModel.ObservableCollection(Of Clerk_Parts.P_RicambiDettaglio)
                         Dim rr_simpleCM As New ObjectModel.ObservableCollection(Of Clerk_Parts.P_RicambiDettaglio)

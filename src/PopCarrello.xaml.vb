@@ -25,7 +25,7 @@ Public Class PopCarrello
         tPrezzo.Text = "Prezzo: " & tryC.Convert(prezzoTot, Nothing, Nothing, Nothing).ToString
         tryC = Nothing
 
-        ' This handler is removed only in chiudi, so every close path must go through chiudi.
+        ' This handler is removed in Me_Closed, however the window closes.
         AddHandler TextBoxQuantitaText.quantitaChanged, AddressOf aggiornaPrezzo
     End Sub
 
@@ -89,8 +89,11 @@ Public Class PopCarrello
     End Sub
 
     Private Sub chiudi()
-        RemoveHandler TextBoxQuantitaText.quantitaChanged, AddressOf aggiornaPrezzo
         Close()
+    End Sub
+
+    Private Sub Me_Closed(sender As Object, e As EventArgs) Handles Me.Closed
+        RemoveHandler TextBoxQuantitaText.quantitaChanged, AddressOf aggiornaPrezzo
     End Sub
 
     Private Sub b_MouseEnter(sender As Object, e As Input.MouseEventArgs) Handles bOk.MouseEnter, bCancel.MouseEnter

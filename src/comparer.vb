@@ -67,7 +67,8 @@ End Class
 
 
 ''' <summary>
-''' Service-record tag elements are duplicates when all ten attributes match.
+''' Service-record tag elements are duplicates when all ten attributes match. The rows name their
+''' attributes in capitals, as ORDTAG and RIFIDTAGLIANDO are read elsewhere.
 ''' </summary>
 Class comparerXElementFromTagdata
     Implements IEqualityComparer(Of XElement)
@@ -76,32 +77,32 @@ Class comparerXElementFromTagdata
         If x Is y Then Return True
         If x Is Nothing OrElse y Is Nothing Then Return False
         ' VB string "=" treats Nothing as equal to "", so a missing attribute equals an empty one.
-        Return x.@Ordine = y.@Ordine AndAlso
-            x.@OrdTag = y.@OrdTag AndAlso
-            x.@RifIDVerifica = y.@RifIDVerifica AndAlso
-            x.@RifIDControllo = y.@RifIDControllo AndAlso
-            x.@RifIDTagliando = y.@RifIDTagliando AndAlso
-            x.@RifIDDoc = y.@RifIDDoc AndAlso
-            x.@TGGNumber = y.@TGGNumber AndAlso
-            x.@DOCNumber = y.@DOCNumber AndAlso
-            x.@RifIDMach = y.@RifIDMach AndAlso
-            x.@WDBNumber = y.@WDBNumber
+        Return x.@ORDINE = y.@ORDINE AndAlso
+            x.@ORDTAG = y.@ORDTAG AndAlso
+            x.@RIFIDVERIFICA = y.@RIFIDVERIFICA AndAlso
+            x.@RIFIDCONTROLLO = y.@RIFIDCONTROLLO AndAlso
+            x.@RIFIDTAGLIANDO = y.@RIFIDTAGLIANDO AndAlso
+            x.@RIFIDDOC = y.@RIFIDDOC AndAlso
+            x.@TGGNUMBER = y.@TGGNUMBER AndAlso
+            x.@DOCNUMBER = y.@DOCNUMBER AndAlso
+            x.@RIFIDMACH = y.@RIFIDMACH AndAlso
+            x.@WDBNUMBER = y.@WDBNUMBER
     End Function
 
     Friend Function PrendiCodiceHash(_item As System.Xml.Linq.XElement) As Integer Implements System.Collections.Generic.IEqualityComparer(Of System.Xml.Linq.XElement).GetHashCode
         If _item Is Nothing Then Return 0
-        Dim key1 As Integer = (_item.@Ordine).GetHashCode
-        Dim key2 As Integer = (_item.@OrdTag).GetHashCode
-        Dim key3 As Integer = (_item.@RifIDVerifica).GetHashCode
-        Dim key4 As Integer = (_item.@RifIDControllo).GetHashCode
-        Dim key5 As Integer = Convert.ToDecimal(_item.@RifIDTagliando.Replace(".", ",")).GetHashCode
-        Dim key6 As Integer = (_item.@RifIDDoc).GetHashCode
-        Dim key7 As Integer = (_item.@TGGNumber).GetHashCode
-        Dim key8 As Integer = (_item.@DOCNumber).GetHashCode
-        Dim key9 As Integer = (_item.@RifIDMach).GetHashCode
-        Dim key10 As Integer = (_item.@WDBNumber).GetHashCode
-        ' Swapping values between two attributes leaves this hash unchanged; Equals still
-        ' separates those elements.
+        Dim key1 As Integer = If(_item.@ORDINE, "").GetHashCode
+        Dim key2 As Integer = If(_item.@ORDTAG, "").GetHashCode
+        Dim key3 As Integer = If(_item.@RIFIDVERIFICA, "").GetHashCode
+        Dim key4 As Integer = If(_item.@RIFIDCONTROLLO, "").GetHashCode
+        Dim key5 As Integer = If(_item.@RIFIDTAGLIANDO, "").GetHashCode
+        Dim key6 As Integer = If(_item.@RIFIDDOC, "").GetHashCode
+        Dim key7 As Integer = If(_item.@TGGNUMBER, "").GetHashCode
+        Dim key8 As Integer = If(_item.@DOCNUMBER, "").GetHashCode
+        Dim key9 As Integer = If(_item.@RIFIDMACH, "").GetHashCode
+        Dim key10 As Integer = If(_item.@WDBNUMBER, "").GetHashCode
+        ' A missing attribute hashes as "", the value that Equals takes it for. Swapping values
+        ' between two attributes leaves this hash unchanged; Equals still separates those elements.
         Return key1 Xor
                key2 Xor
                key3 Xor

@@ -33,11 +33,14 @@ Public Class ca
                 ' The checks above use trimmed text, but this stores the fields exactly as typed,
                 ' spaces included.
                 associaCOntrolli(1)
-                ' The dialog's result is whatever the configuration save returns. Setting
-                ' DialogResult only works when the window was opened with ShowDialog.
-                DialogResult = ModConfigXML.SetGlobalVarList(GlobalIOMode.Output)
-                Me.Close()
-                Return 'Everything is fine
+                ' Setting DialogResult only works when the window was opened with ShowDialog. A
+                ' failed save keeps the window open with a warning, so it can be tried again.
+                If ModConfigXML.SetGlobalVarList(GlobalIOMode.Output) Then
+                    DialogResult = True
+                    Me.Close()
+                    Return 'Everything is fine
+                End If
+                attMal = "Attenzione: impossibile salvare i dati!"
             End If
 
             If attMal <> "" Then 'Bad
@@ -48,7 +51,7 @@ Public Class ca
                 Me.tFocusPop.Focus()
             End If
         Catch ex As Exception
-
+            MessageBox.Show(ex.Message, CP_Const.sNomeApp)
         End Try
     End Sub
 

@@ -36,7 +36,17 @@ Public Class LogicTests
             End Using
             Assert.Equal("COMPANY_NAME", letti(0).FieldName)
             Assert.Equal("Officina Rossi", letti(0).Fieldvalue)
+
+            ' Each field is then read from the array; one the file lacks keeps its value, no error.
+            ModConfigXML.XMLConfSet_Array = letti
+            Dim leggi As Reflection.MethodInfo = GetType(XMLConfSet).Assembly.GetType("Clerk_Parts.ModConfigXML").GetMethod("XMLConfSet_Element", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+            Dim nome() As Object = {GlobalIOMode.Input, "COMPANY_NAME", ""}
+            Dim fax() As Object = {GlobalIOMode.Input, "COMPANY_FAX", "0123"}
+            Assert.Equal(0, leggi.Invoke(Nothing, nome))
+            Assert.Equal(0, leggi.Invoke(Nothing, fax))
+            Assert.Equal({"Officina Rossi", "0123"}, {CStr(nome(2)), CStr(fax(2))})
         Finally
+            ModConfigXML.XMLConfSet_Array = Nothing
             File.Delete(path)
         End Try
     End Sub
@@ -136,6 +146,15 @@ Public Class LogicTests
 
         veicoli.addDataXE(cars.Elements.Take(1))
         Assert.Equal("Golf", veicoli.VeicoliAutodata_1List.Single.desc)
+    End Sub
+
+    ' Schedules: the parts rows of a further schedule type are added without those already listed;
+    ' rows are compared on their capitalised attributes, a missing one as an empty one.
+    <Fact>
+    Public Sub ScheduleTagRowsAddedOnce()
+        Dim elencate() As XElement = {<row TAGID="VX_1" ORDTAG="1" RIFIDTAGLIANDO="1.5"/>}
+        Dim nuove() As XElement = {<row TAGID="VX_1" ORDTAG="1" RIFIDTAGLIANDO="1.5"/>, <row TAGID="VX_2" ORDTAG="2"/>}
+        Assert.Equal({"VX_2"}, nuove.Except(elencate, New comparerXElementFromTagdata).Select(Function(x) x.@TAGID))
     End Sub
 
     ' Commands: IsEnabled drives CanExecute and tells bound controls on every assignment.
