@@ -107,14 +107,14 @@ Partial Public NotInheritable Class Clerk_Parts_Main
     End Sub
 
     ''' <summary>
-    ''' The lens of an article row: its picture in cb, which can print it.
+    ''' The lens of an article row: its picture in PopImmagine, which can print it.
     ''' </summary>
     Private Sub apriWinLente(ByVal item As P_RicambiItem, ByVal dettaglio As P_RicambiDettaglio)
         If dettaglio.immagine = "" Then
             MessageBox.Show("Immagine non disponibile!", CP_Const.sNomeApp)
             Return
         End If
-        Dim w As New cb(dettaglio.immagine)
+        Dim w As New PopImmagine(dettaglio.immagine)
         w.Owner = Me
         GridPrincipale.Opacity = 0.5
         w.ShowDialog()

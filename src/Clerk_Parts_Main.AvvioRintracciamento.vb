@@ -190,12 +190,12 @@ Partial Public NotInheritable Class Clerk_Parts_Main
     End Sub
 
     Private Sub impostaDatiAzienda(ByRef sPassReturn As String, c As ClassCrypt, bChiudi As Boolean)
-        Dim ca As New ca()
-        ca.Owner = Me
+        Dim popDati As New PopDatiAzienda()
+        popDati.Owner = Me
         GridPrincipale.Opacity = 0.50
-        ca.ShowDialog()
+        popDati.ShowDialog()
 
-        If ca.DialogResult = True Then
+        If popDati.DialogResult = True Then
             If c.controlliPreliminari(CP_Const.sPathDati, "", sPassReturn, False) Then
                 If tds Is Nothing Then apriServizioSpecialIntro()
             Else
@@ -209,7 +209,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
         End If
 
         GridPrincipale.Opacity = 1
-        ca = Nothing
+        popDati = Nothing
     End Sub
 
     Private Sub impostaPassword(ByVal bOpacizza As Boolean, ByRef sPassReturn As String)

@@ -289,7 +289,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
     End Sub
 
     ''' <summary>
-    ''' Opens the company data (ca) to change them; impostaDatiAzienda saves them and runs the
+    ''' Opens the company data (PopDatiAzienda) to change them; impostaDatiAzienda saves them and runs the
     ''' registration check again. Cancelling leaves the window open.
     ''' </summary>
     Private Sub btnAnagraficheAggiorna_Click(sender As Object, e As RoutedEventArgs) Handles bDatiAzienda.Click

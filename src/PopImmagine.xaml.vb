@@ -2,7 +2,7 @@ Imports System.Windows.Media.Imaging
 Imports System.Windows
 Imports System.Windows.Controls
 
-Public Class cb
+Public Class PopImmagine
     Public Sub New(sImgPath As String)
         InitializeComponent()
         Dim Bi As New BitmapImage()

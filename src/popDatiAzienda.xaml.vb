@@ -3,7 +3,7 @@ Imports System.Windows.Controls
 Imports System.Windows.Input
 Imports System.Windows.Media
 
-Public Class ca
+Public Class PopDatiAzienda
     Private Sub Me_KeyUp(sender As Object, e As KeyEventArgs) Handles Me.KeyUp
         Dim ss As String = CF.controllaKey(e.Key)
         If ss = "invio" Then
