@@ -153,7 +153,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
                 End If
             Next
             For Each o As olioTemp In lOli.GroupBy(Function(f) f.Desc & " - " & f.Valore).Select(Function(g) g.OrderBy(Function(f) f.Ordine).First)
-                lAllOli.Add(New P_RicambiSpeciali_2(o.ID, If(o.Valore = "", o.Desc, o.Desc & " - " & o.Valore)))
+                lAllOli.Add(New P_RicambiSpecialiItem(o.ID, If(o.Valore = "", o.Desc, o.Desc & " - " & o.Valore)))
             Next
         Catch ex As Exception
         End Try
@@ -205,7 +205,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
         RemoveHandler pop.carrelloOil, AddressOf aggiungiOlioCarrello
     End Sub
 
-    Private Sub aggiungiOlioCarrello(ByRef rs As P_RicambiSpeciali_2, ByVal sDesc As String)
+    Private Sub aggiungiOlioCarrello(ByRef rs As P_RicambiSpecialiItem, ByVal sDesc As String)
         carrello.AddData(New P_RicambiCarrelloItem("", rs.id, sDesc & " " & rs.descrizione, 1, 0, ""))
     End Sub
 

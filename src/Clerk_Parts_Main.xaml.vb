@@ -66,7 +66,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
     Dim sMessaggioServizio As String = "Servizio attualmente non disponibile, riprovare più tardi!"
     Friend Shared bTagliandiWDB As Boolean = True
 
-    Dim lAllOli As New List(Of P_RicambiSpeciali_2)
+    Dim lAllOli As New List(Of P_RicambiSpecialiItem)
 
     Dim xeTagListD As IEnumerable(Of XElement) = Nothing
 

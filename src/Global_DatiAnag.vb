@@ -1,4 +1,4 @@
-Imports A_Library
+Imports A4Library
 
 Module Global_DatiAnag
     'Anagrafica Azienda

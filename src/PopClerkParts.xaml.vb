@@ -103,7 +103,7 @@ Public Class PopClerkParts
             txtHeader.Text = "ULTIMI VEICOLI SELEZIONATI"
             dgUltimeRicerche.Visibility = Visibility.Visible
         ElseIf bCarAutodata Then
-            Dim pVei As P_VeicoliAutodata_1 = BindingOperations.GetBindingExpression(lbVeicoliAutodata, ItemsControl.ItemsSourceProperty).DataItem
+            Dim pVei As P_VeicoliAutodata = BindingOperations.GetBindingExpression(lbVeicoliAutodata, ItemsControl.ItemsSourceProperty).DataItem
             ' bTagliandiWDB picks the source, so it must match the constructor used: the XML
             ' constructor when set, the service array otherwise. If it doesn't match, the data
             ' passed is Nothing.
@@ -189,8 +189,8 @@ Public Class PopClerkParts
 
         If e.AddedItems IsNot Nothing AndAlso e.AddedItems.Count > 0 Then
 
-            ' Items in this list must be P_VeicoliAutodata_2, or the cast fails.
-            Dim p As P_VeicoliAutodata_2 = e.AddedItems(0)
+            ' Items in this list must be P_VeicoliAutodataItem, or the cast fails.
+            Dim p As P_VeicoliAutodataItem = e.AddedItems(0)
             _autodataCarId = p.id
             Me.DialogResult = True
             Me.Close()

@@ -1,7 +1,7 @@
 Imports System.ComponentModel
 Imports System.Windows
 Imports System.Windows.Controls
-Imports A_Library
+Imports A4Library
 
 Public Class bz
     Public ReadOnly Property DocAIItem As P_DocAIItem

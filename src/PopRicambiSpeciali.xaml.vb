@@ -10,11 +10,11 @@ Imports System.Windows.Markup
 Imports System.Windows.Media.Effects
 Class PopRicambiSpeciali
     Dim oi As net.telvodorsrl.ServiceScheduled.AutoDataOilInformations() = Nothing
-    Dim oilsWDB As List(Of P_RicambiSpeciali_2) = Nothing
+    Dim oilsWDB As List(Of P_RicambiSpecialiItem) = Nothing
     Dim opRef As String = ""
     Dim desc As String = ""
     Dim rc As P_RicambiCarrello = Nothing
-    Friend Event carrelloOil(ByRef rs As P_RicambiSpeciali_2, ByVal sDesc As String)
+    Friend Event carrelloOil(ByRef rs As P_RicambiSpecialiItem, ByVal sDesc As String)
     Public Sub New(ByVal oiPass As net.telvodorsrl.ServiceScheduled.AutoDataOilInformations(), ByVal opRefPass As String, ByVal descPass As String, ByVal rcPass As P_RicambiCarrello)
 
         ' This call is required by the designer.
@@ -26,7 +26,7 @@ Class PopRicambiSpeciali
         Me.desc = descPass
         Me.rc = rcPass
     End Sub
-    Public Sub New(ByVal oilsWDBPass As List(Of P_RicambiSpeciali_2), ByVal opRefPass As String, ByVal descPass As String, ByVal rcPass As P_RicambiCarrello)
+    Public Sub New(ByVal oilsWDBPass As List(Of P_RicambiSpecialiItem), ByVal opRefPass As String, ByVal descPass As String, ByVal rcPass As P_RicambiCarrello)
 
         ' This call is required by the designer.
         InitializeComponent()
@@ -42,7 +42,7 @@ Class PopRicambiSpeciali
         ' The grid's source is the iOil resource in the XAML. Reading it back through the binding
         ' gets that same instance, so filling it fills the grid.
         Dim be = System.Windows.Data.BindingOperations.GetBindingExpression(dg, System.Windows.Controls.ItemsControl.ItemsSourceProperty)
-        Dim iOil As P_RicambiSpeciali_1 = be.DataItem
+        Dim iOil As P_RicambiSpeciali = be.DataItem
         ' Saved data wins over the service list. If both are missing or empty, the grid stays
         ' empty but the header is still set.
         If (oilsWDB IsNot Nothing AndAlso oilsWDB.Count > 0) Then
@@ -61,7 +61,7 @@ Class PopRicambiSpeciali
         ' The click may land on the inner TextBlock, so walk up to the row holding the part.
         Dim row As System.Windows.Controls.DataGridRow = CF.FindVisualParent(Of System.Windows.Controls.DataGridRow)(e.OriginalSource)
         If (row IsNot Nothing) Then
-            Dim R As P_RicambiSpeciali_2 = row.DataContext
+            Dim R As P_RicambiSpecialiItem = row.DataContext
             ' If no row is found, nothing is sent and the popup stays open.
             RaiseEvent carrelloOil(R, desc)
             Me.Close()

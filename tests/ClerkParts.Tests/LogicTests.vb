@@ -140,7 +140,7 @@ Public Class LogicTests
                                    <car ID="1" Veicolo="Golf" Kw="55" Cv="75" Sagoma="B"/>
                                    <car ID="2" Veicolo="Golf" Kw="81" Cv="110" Sagoma="B"/>
                                </cars>
-        Dim veicoli As New P_VeicoliAutodata_1
+        Dim veicoli As New P_VeicoliAutodata
         veicoli.addDataXE(cars.Elements)
         Assert.Equal("Golf   ( Kw: 55 Cv: 75 )", veicoli.VeicoliAutodata_1List(0).desc)
 

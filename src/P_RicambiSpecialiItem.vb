@@ -1,16 +1,17 @@
 Imports System.ComponentModel
-Public Class P_VeicoliAutodata_2
+
+''' <summary>
+''' One special part, such as an oil, as PopRicambiSpeciali lists it: its reference and its text.
+''' </summary>
+Public Class P_RicambiSpecialiItem
     Implements INotifyPropertyChanged
 
     Private _id As String = ""
-    Private _desc As String = ""
+    Private _descrizione As String = ""
 
-    ''' <summary>
-    ''' Writes the fields directly, so construction raises no PropertyChanged.
-    ''' </summary>
-    Public Sub New(ByVal idPass As String, ByVal descPass As String)
+    Public Sub New(ByVal idPass As String, ByVal descrizionePass As String)
         _id = idPass
-        _desc = descPass
+        _descrizione = descrizionePass
     End Sub
 
     Public Property id() As String
@@ -18,22 +19,20 @@ Public Class P_VeicoliAutodata_2
             Return Me._id
         End Get
         Set(ByVal value As String)
-            ' Object.Equals tolerates Nothing; an unchanged value raises no event.
             If Not Object.Equals(Me._id, value) Then
                 Me._id = value
-                ' The name passed must match the property name, or bound screens miss the change.
                 OnPropertyChanged("id")
             End If
         End Set
     End Property
-    Public Property desc() As String
+    Public Property descrizione() As String
         Get
-            Return Me._desc
+            Return Me._descrizione
         End Get
         Set(ByVal value As String)
-            If Not Object.Equals(Me._desc, value) Then
-                Me._desc = value
-                OnPropertyChanged("desc")
+            If Not Object.Equals(Me._descrizione, value) Then
+                Me._descrizione = value
+                OnPropertyChanged("descrizione")
             End If
         End Set
     End Property

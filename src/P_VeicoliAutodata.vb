@@ -1,10 +1,10 @@
 Imports System.Collections.ObjectModel
 Imports net.telvodorsrl.ServiceScheduled
 
-Public Class P_VeicoliAutodata_1
+Public Class P_VeicoliAutodata
 
-    Private _VeicoliAutodata_1List As ObservableCollection(Of P_VeicoliAutodata_2)
-    Public ReadOnly Property VeicoliAutodata_1List() As ObservableCollection(Of P_VeicoliAutodata_2)
+    Private _VeicoliAutodata_1List As ObservableCollection(Of P_VeicoliAutodataItem)
+    Public ReadOnly Property VeicoliAutodata_1List() As ObservableCollection(Of P_VeicoliAutodataItem)
         Get
             Return _VeicoliAutodata_1List
         End Get
@@ -15,7 +15,7 @@ Public Class P_VeicoliAutodata_1
     End Sub
 
     Public Sub New()
-        _VeicoliAutodata_1List = New ObservableCollection(Of P_VeicoliAutodata_2)
+        _VeicoliAutodata_1List = New ObservableCollection(Of P_VeicoliAutodataItem)
     End Sub
 
     Sub addData(c() As AutoDataCarCompatibleInfo)
@@ -29,7 +29,7 @@ Public Class P_VeicoliAutodata_1
                     ' Only one trailing comma is removed.
                     descX = descX.Remove(descX.Length - 1, 1)
                 End If
-                VeicoliAutodata_1List.Add(New P_VeicoliAutodata_2(i.CarID, descX)) ' aggiunta nella collection che popola YEAR della TABELLA
+                VeicoliAutodata_1List.Add(New P_VeicoliAutodataItem(i.CarID, descX)) ' aggiunta nella collection che popola YEAR della TABELLA
             Next
         Catch ex As Exception
         End Try
@@ -69,7 +69,7 @@ Public Class P_VeicoliAutodata_1
                 ' 75 )".
                 If mySquadra <> "" Then mySquadra = String.Format("   ( {0} )", mySquadra)
                 Dim myVeicolo = i.Veicolo & mySquadra
-                VeicoliAutodata_1List.Add(New P_VeicoliAutodata_2(i.ID, myVeicolo)) ' aggiunta nella collection che popola YEAR della TABELLA
+                VeicoliAutodata_1List.Add(New P_VeicoliAutodataItem(i.ID, myVeicolo)) ' aggiunta nella collection che popola YEAR della TABELLA
             Next
 
         Catch ex As Exception
@@ -78,4 +78,4 @@ Public Class P_VeicoliAutodata_1
 
     End Sub
 
-End Class 'P_VeicoliAutodata_1
+End Class 'P_VeicoliAutodata

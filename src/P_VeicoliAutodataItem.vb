@@ -1,17 +1,16 @@
 Imports System.ComponentModel
-
-''' <summary>
-''' One special part, such as an oil, as PopRicambiSpeciali lists it: its reference and its text.
-''' </summary>
-Public Class P_RicambiSpeciali_2
+Public Class P_VeicoliAutodataItem
     Implements INotifyPropertyChanged
 
     Private _id As String = ""
-    Private _descrizione As String = ""
+    Private _desc As String = ""
 
-    Public Sub New(ByVal idPass As String, ByVal descrizionePass As String)
+    ''' <summary>
+    ''' Writes the fields directly, so construction raises no PropertyChanged.
+    ''' </summary>
+    Public Sub New(ByVal idPass As String, ByVal descPass As String)
         _id = idPass
-        _descrizione = descrizionePass
+        _desc = descPass
     End Sub
 
     Public Property id() As String
@@ -19,20 +18,22 @@ Public Class P_RicambiSpeciali_2
             Return Me._id
         End Get
         Set(ByVal value As String)
+            ' Object.Equals tolerates Nothing; an unchanged value raises no event.
             If Not Object.Equals(Me._id, value) Then
                 Me._id = value
+                ' The name passed must match the property name, or bound screens miss the change.
                 OnPropertyChanged("id")
             End If
         End Set
     End Property
-    Public Property descrizione() As String
+    Public Property desc() As String
         Get
-            Return Me._descrizione
+            Return Me._desc
         End Get
         Set(ByVal value As String)
-            If Not Object.Equals(Me._descrizione, value) Then
-                Me._descrizione = value
-                OnPropertyChanged("descrizione")
+            If Not Object.Equals(Me._desc, value) Then
+                Me._desc = value
+                OnPropertyChanged("desc")
             End If
         End Set
     End Property

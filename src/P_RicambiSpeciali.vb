@@ -5,25 +5,25 @@ Imports System.Collections.ObjectModel
 ''' operation text come with the data: the window shows the text itself, and picking a row hands
 ''' it to the cart through the window's carrelloOil event.
 ''' </summary>
-Public Class P_RicambiSpeciali_1
+Public Class P_RicambiSpeciali
 
-    Private _RicambiSpecialiList As ObservableCollection(Of P_RicambiSpeciali_2)
-    Public ReadOnly Property RicambiSpecialiList() As ObservableCollection(Of P_RicambiSpeciali_2)
+    Private _RicambiSpecialiList As ObservableCollection(Of P_RicambiSpecialiItem)
+    Public ReadOnly Property RicambiSpecialiList() As ObservableCollection(Of P_RicambiSpecialiItem)
         Get
             Return _RicambiSpecialiList
         End Get
     End Property
 
     Public Sub New()
-        _RicambiSpecialiList = New ObservableCollection(Of P_RicambiSpeciali_2)
+        _RicambiSpecialiList = New ObservableCollection(Of P_RicambiSpecialiItem)
     End Sub
 
     ''' <summary>
     ''' The oils of the vehicle read from the catalogue, all of them.
     ''' </summary>
-    Public Sub addDataWDB(ByVal l As List(Of P_RicambiSpeciali_2), ByVal rc As P_RicambiCarrello, ByVal desc As String)
+    Public Sub addDataWDB(ByVal l As List(Of P_RicambiSpecialiItem), ByVal rc As P_RicambiCarrello, ByVal desc As String)
         _RicambiSpecialiList.Clear()
-        For Each r As P_RicambiSpeciali_2 In l
+        For Each r As P_RicambiSpecialiItem In l
             _RicambiSpecialiList.Add(r)
         Next
     End Sub
@@ -34,7 +34,7 @@ Public Class P_RicambiSpeciali_1
     Public Sub addData(ByVal oi() As net.telvodorsrl.ServiceScheduled.AutoDataOilInformations, ByVal opRef As String, ByVal rc As P_RicambiCarrello, ByVal desc As String)
         _RicambiSpecialiList.Clear()
         For Each o As net.telvodorsrl.ServiceScheduled.AutoDataOilInformations In oi
-            If o.Opref = opRef Then _RicambiSpecialiList.Add(New P_RicambiSpeciali_2(o.Opref, o.OpText))
+            If o.Opref = opRef Then _RicambiSpecialiList.Add(New P_RicambiSpecialiItem(o.Opref, o.OpText))
         Next
     End Sub
 
