@@ -244,10 +244,10 @@ Partial Public NotInheritable Class Clerk_Parts_Main
                 Else
                     Dim selMar As New A4Library.ParamVehicleManufacturers3
                     selMar.LinkingTargetType = clCarType.LinkedTargetType
-                    selMar.CountriesCarSelection = "IT"
-                    selMar.CountryGroupFlag = False
-                    selMar.EvalFavor = False
-                    selMar.FavouredList = Convert.ToInt32(False)
+                    selMar.CountriesCarSelection = CP_Const.CountriesCarSelection
+                    selMar.CountryGroupFlag = CP_Const.CountryGroupFlag
+                    selMar.EvalFavor = CP_Const.EvalFavor
+                    selMar.FavouredList = Convert.ToInt32(CP_Const.FavouredList)
                     CF.setExternalIP()
                     Dim toRet As Dictionary(Of Long, String) = tds.GetManufacturers(selMar)
                     btemp.GetDataFromCollection(toRet)
@@ -328,10 +328,10 @@ Partial Public NotInheritable Class Clerk_Parts_Main
                         lbMarche.Margin = New Thickness(0, 5, 0, lbMarche.Margin.Bottom)
                         Dim slectNew As New A4Library.ParamVehicleManufacturers3
                         slectNew.LinkingTargetType = clCarType.LinkedTargetType
-                        slectNew.CountriesCarSelection = "IT"
-                        slectNew.CountryGroupFlag = False
-                        slectNew.EvalFavor = False
-                        slectNew.FavouredList = Convert.ToInt32(False)
+                        slectNew.CountriesCarSelection = CP_Const.CountriesCarSelection
+                        slectNew.CountryGroupFlag = CP_Const.CountryGroupFlag
+                        slectNew.EvalFavor = CP_Const.EvalFavor
+                        slectNew.FavouredList = Convert.ToInt32(CP_Const.FavouredList)
                         CF.setExternalIP()
                         Dim toRet As Dictionary(Of Long, String) = tds.GetManufacturers(slectNew)
                         btemp.GetDataFromCollection(toRet)
@@ -365,10 +365,10 @@ Partial Public NotInheritable Class Clerk_Parts_Main
                     Else
                         Dim selModels As New A4Library.ParamVehicleModels3
                         selModels.LinkingTargetType = clCarType.LinkedTargetType
-                        selModels.CountriesCarSelection = "IT"
-                        selModels.CountryGroupFlag = False
-                        selModels.EvalFavor = False
-                        selModels.FavouredList = Convert.ToInt32(False)
+                        selModels.CountriesCarSelection = CP_Const.CountriesCarSelection
+                        selModels.CountryGroupFlag = CP_Const.CountryGroupFlag
+                        selModels.EvalFavor = CP_Const.EvalFavor
+                        selModels.FavouredList = Convert.ToInt32(CP_Const.FavouredList)
                         selModels.ManuId = sManuID
                         CF.setExternalIP()
                         Dim models As List(Of A4Library.A4VehicleModels) = tds.GetVehicleModels3(selModels)
@@ -383,7 +383,6 @@ Partial Public NotInheritable Class Clerk_Parts_Main
                 lbMarche.Cursor = Cursors.Arrow
             End If
         Catch ex As Exception
-            Dim st As String = ""
             lbMarche.Cursor = Cursors.Arrow
             MessageBox.Show(sMessaggioServizio, CP_Const.sNomeApp)
         End Try
@@ -440,7 +439,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
         CF.setExternalIP()
         Dim cic As List(Of A4Library.A4VehicleIdsByCarTypeManuIdModelIdCriteria3) = tds.GetVehicleIdsByCriteria(vic)
         If cic IsNot Nothing AndAlso cic.Count > 0 Then
-            For IndexRichieste As Integer = 0 To Convert.ToInt32(Math.Truncate(cic.Count / 25))
+            For IndexRichieste As Integer = 0 To cic.Count \ 25
                 ltemp.AddRange(get25vehicles(cic.Select(Function(f) CType(f.carId, Integer?)).Skip(IndexRichieste * 25).Take(25).ToArray))
             Next
         End If
@@ -480,7 +479,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
             Dim dgCell As System.Windows.Controls.DataGridCell = cellsPresnter.ItemContainerGenerator.ContainerFromIndex(1)
 
             Dim cpTemp As TextBlock = dgCell.Content
-            Dim sIdVeicolo As String = cpTemp.Text.ToString.Trim
+            Dim sIdVeicolo As String = cpTemp.Text.Trim
             ' A compared trim carries its own model, which the originals look-up needs.
             Dim riga As P_AllestimentoItem = TryCast(dgr.Item, P_AllestimentoItem)
             dettagliVeicolo(sIdVeicolo, If(riga Is Nothing, "", riga.ModId))
@@ -524,8 +523,8 @@ Partial Public NotInheritable Class Clerk_Parts_Main
                 s1.Axles = False
                 s1.Cabs = False
                 s1.CarIds = arrInt
-                s1.CountryGroupFlag = False
-                s1.CountryUserSetting = "IT"
+                s1.CountryGroupFlag = CP_Const.CountryGroupFlag
+                s1.CountryUserSetting = CP_Const.CountryUserSetting
                 s1.MotorCodes = True
                 s1.SecondaryTypes = False
                 s1.VehicleDetails2 = True

@@ -26,7 +26,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
                     ' "Ricambi" is added only when the provider document has a KLD_TABLE_HEADER_6
                     ' table holding a "Controlli_Ricambi" row. A table or row without a header
                     ' attribute throws here, and the outer Catch handles it.
-                    If XElement.Parse(ClassCrypt.APICall(String.Format($"car/{tipiTagliandi(0).AutodataCarID}/doctag/{vs.linkId}.ado"))).
+                    If XElement.Parse(ClassCrypt.APICall($"car/{tipiTagliandi(0).AutodataCarID}/doctag/{vs.linkId}.ado")).
                          Descendants("table").
                          Where(Function(na) na.Attribute("header").Value = "KLD_TABLE_HEADER_6").
                          Elements("row").
@@ -82,9 +82,6 @@ Partial Public NotInheritable Class Clerk_Parts_Main
                                 lAtaChildNodes = lAtaAllChildNodes.ToArray
                                 lAtdChildNodes = lAtdAllChildNodes.ToArray
                             Else
-                                Dim lAllChildNodes As New List(Of net.telvodorsrl.ServiceScheduledTree.AutoDataScheduledChildNode)
-                                Dim lReturnText As String = ""
-
                                 Dim a4ms As New A4Library.TelvoDorServices.AbsoluteRepairAndServices
                                 Dim lChildNodes = a4ms.GetChildNodesFromServiceScheduled(sCarID_Speciale, "5", vs.linkId)
                                 Dim lParentNode() As AutoDataScheduledChildNode = a4ms.GetChildNodesFromServiceScheduled(sCarID_Speciale, "4", vs.linkId)
@@ -98,7 +95,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
                                 lAtdChildNodes = lUserAllChildNodes.ToArray
                             End If
 
-                            Dim gMain = CType(BindingOperations.GetBindingExpression(tvTagliandi3, ItemsControl.ItemsSourceProperty), BindingExpression)
+                            Dim gMain = BindingOperations.GetBindingExpression(tvTagliandi3, ItemsControl.ItemsSourceProperty)
                             Dim wRic As P_TagliandiTV_1 = gMain.DataItem
 
                             ' An empty string from addDataControlli means the data was loaded. Any
@@ -204,7 +201,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
                                     ' empty, and the parts are then added without a GA filter.
                                     Try
                                         If isSoloOriginali Then
-                                            Dim gMain = CType(BindingOperations.GetBindingExpression(lbPartsMain, ItemsControl.ItemsSourceProperty), BindingExpression)
+                                            Dim gMain = BindingOperations.GetBindingExpression(lbPartsMain, ItemsControl.ItemsSourceProperty)
                                             Dim wPart As P_MainParts = gMain.DataItem
                                             lGroup.AddRange((From a In wPart.e.TreeNodes Select CType(a.GenericArticle, Integer?)).Distinct)
                                         End If
@@ -228,7 +225,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
                         ' After a load, the other service tree is deselected and collapsed, so
                         ' only one tree shows a selection.
                         tv = If(tv.Name = "tvTagliandi1", tvTagliandi2, tvTagliandi1)
-                        Dim gTv = CType(BindingOperations.GetBindingExpression(tv, ItemsControl.ItemsSourceProperty), BindingExpression)
+                        Dim gTv = BindingOperations.GetBindingExpression(tv, ItemsControl.ItemsSourceProperty)
                         Dim wTv As P_Tagliandi = gTv.DataItem
                         wTv.deselezionaECollassa()
                     End If

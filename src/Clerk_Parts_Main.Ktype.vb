@@ -25,9 +25,9 @@ Partial Public Class Clerk_Parts_Main
         vByIdsParam.Axles = False
         vByIdsParam.Cabs = False
         vByIdsParam.CarIds = carIDArray
-        vByIdsParam.CountryGroupFlag = False
+        vByIdsParam.CountryGroupFlag = CP_Const.CountryGroupFlag
         ' Every lookup uses the fixed country setting "IT", regardless of where the clerk is.
-        vByIdsParam.CountryUserSetting = "IT"
+        vByIdsParam.CountryUserSetting = CP_Const.CountryUserSetting
         vByIdsParam.MotorCodes = True
         vByIdsParam.SecondaryTypes = False
         vByIdsParam.VehicleDetails2 = True

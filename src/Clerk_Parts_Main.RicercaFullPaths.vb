@@ -13,7 +13,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
         ' was.
         If Long.TryParse(sCarID, carId) Then
             Dim ParamIn As New ParamLinkedChildNodesAllLink
-            ParamIn.LinkingTargetId = CLng(sCarID)
+            ParamIn.LinkingTargetId = carId
             ParamIn.ChildNodes = True
             ParamIn.LinkingTargetType = clCarType.LinkedTargetType
             ParamIn.ParentNodeId = 0

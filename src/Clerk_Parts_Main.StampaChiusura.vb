@@ -203,7 +203,6 @@ Partial Public NotInheritable Class Clerk_Parts_Main : Inherits Window : Impleme
             ' The second argument is the job description shown in the print queue.
             pd.PrintDocument(paginator, "Richiami case auto")
             doc = Nothing
-            doc = Nothing
             table = Nothing
         End If
     End Sub
@@ -461,13 +460,13 @@ Partial Public NotInheritable Class Clerk_Parts_Main : Inherits Window : Impleme
                     If vehiclesFounded.Count > 0 Then
                         Dim listKtype As New List(Of String)
                         For Each nodo As XmlNode In vehiclesFounded
-                            Dim _txt__ As String = nodo.InnerXml.Trim
-                            If Not String.IsNullOrEmpty(_txt__) Then
-                                If _txt__.Count > 4 Then
+                            Dim sIdTipoVeicolo As String = nodo.InnerXml.Trim
+                            If Not String.IsNullOrEmpty(sIdTipoVeicolo) Then
+                                If sIdTipoVeicolo.Count > 4 Then
                                     ' Drops the first character and the last three: a 9-character
                                     ' value "ABCDEFGHI" gives "BCDEF". The length check above
                                     ' keeps the result at least one character long.
-                                    listKtype.Add(_txt__.Substring(1, _txt__.Length - 4))
+                                    listKtype.Add(sIdTipoVeicolo.Substring(1, sIdTipoVeicolo.Length - 4))
                                 End If
                             End If
                         Next

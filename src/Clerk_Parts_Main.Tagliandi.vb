@@ -120,17 +120,17 @@ Partial Public NotInheritable Class Clerk_Parts_Main
     ''' One schedule of the model row r of the catalogue's schedule document: OrdTag is its ORDINE,
     ''' Tagliando its description as the catalogue data carry it (Revisioni_Riviste_Vicino of its
     ''' TAGDATA rows, ORDTAG = ORDINE; the ORDINE itself when it has none), RifIDTagliando the
-    ''' RIFIDTAGLIANDO of its parts (oingu) or else its ORDINE, HaRicambi whether it has parts.
+    ''' RIFIDTAGLIANDO of its parts (rifIdTagliando) or else its ORDINE, HaRicambi whether it has parts.
     ''' </summary>
-    Private Function CreateTagliandiFromScheduledModels(r As XElement, oingu As String) As TagliandoModello
+    Private Function CreateTagliandiFromScheduledModels(r As XElement, rifIdTagliando As String) As TagliandoModello
         Dim dOrdine As Decimal = CDec(r.Attribute("ORDINE").Value)
         Dim sDesc As String = (From x In xeTagAllData
                                Where x.@ORDTAG <> "" AndAlso x.<Revisioni_Riviste_Vicino>.Value <> "" AndAlso CDec(x.@ORDTAG) = dOrdine
                                Select x.<Revisioni_Riviste_Vicino>.Value).FirstOrDefault
         Return New TagliandoModello With {.OrdTag = dOrdine,
                                           .Tagliando = If(sDesc, r.@ORDINE),
-                                          .RifIDTagliando = If(oingu, r.@ORDINE),
-                                          .HaRicambi = oingu IsNot Nothing}
+                                          .RifIDTagliando = If(rifIdTagliando, r.@ORDINE),
+                                          .HaRicambi = rifIdTagliando IsNot Nothing}
     End Function
 
     ''' <summary>

@@ -59,7 +59,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
                     ' Fields are separated by ";" and the four ids by ",", with a trailing ";",
                     ' e.g. "Make;Model;Trim;Codes;12,345,6789,T;90 CV - 66 KW;". Motor codes are
                     ' left blank when isSoloOriginali.
-                    lstAppo.Add(String.Format("{1}{0}{2}{0}{3}{0}{4}{0}{5},{6},{7},{8}{0}{9}{0}", ";", sManuName.Trim, sModName.Trim, sCarName.Trim, _
+                    lstAppo.Add(String.Format(CP_Const.sFormatoCodice, ";", sManuName.Trim, sModName.Trim, sCarName.Trim, _
                             If(isSoloOriginali, "", sMotorCodes), sManuID, sModId, sCarID, clCarType.carType, sPotenza))
                     _StringaReturn = lstAppo.ToArray
                     ' Setting DialogResult only works on a window opened with ShowDialog. Exit Sub
@@ -105,7 +105,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
     Private Sub setStringaVeicolo()
         ' Same layout as the returned string, but the motor codes are always included and are not
         ' trimmed.
-        _StringaVeicolo = String.Format("{1}{0}{2}{0}{3}{0}{4}{0}{5},{6},{7},{8}{0}{9}{0}", ";", sManuName.Trim, sModName.Trim, sCarName.Trim, sMotorCodes, sManuID, sModId, sCarID, clCarType.carType, sPotenza)
+        _StringaVeicolo = String.Format(CP_Const.sFormatoCodice, ";", sManuName.Trim, sModName.Trim, sCarName.Trim, sMotorCodes, sManuID, sModId, sCarID, clCarType.carType, sPotenza)
     End Sub
 
     Private Sub gotoTree()
@@ -209,7 +209,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
             gotoTree()
         Else
             Dim lstAppo As New List(Of String)
-            lstAppo.Add(String.Format("{1}{0}{2}{0}{3}{0}{4}{0}{5},{6},{7},{8}{0}{9}{0}", ";", sManuName.Trim, sModName.Trim, sCarName.Trim, sMotorCodes.Trim, sManuID, sModId, sCarID, _
+            lstAppo.Add(String.Format(CP_Const.sFormatoCodice, ";", sManuName.Trim, sModName.Trim, sCarName.Trim, sMotorCodes.Trim, sManuID, sModId, sCarID, _
                    clCarType.carType, sPotenza))
             _StringaReturn = lstAppo.ToArray
             Me.DialogResult = True
@@ -266,8 +266,8 @@ Partial Public NotInheritable Class Clerk_Parts_Main
                 Else
                     Dim args As New ParamMotorsByCarTypeManuIdTerm
                     args.CarType = clCarType.LinkedTargetType
-                    args.CountriesCarSelection = "IT"
-                    args.CountryGroupFlag = False
+                    args.CountriesCarSelection = CP_Const.CountriesCarSelection
+                    args.CountryGroupFlag = CP_Const.CountryGroupFlag
                     ' sManuID must already hold the selected brand's numeric id.
                     args.ManuId = CLng(sManuID)
                     args.MotorCode = sCerca
@@ -314,8 +314,8 @@ Partial Public NotInheritable Class Clerk_Parts_Main
             If sMess = "" AndAlso lMotorID > 0 Then
                 Dim args As New ParamVehicleIdsByMotor2
                 args.CarType = clCarType.LinkedTargetType
-                args.CountriesCarSelection = "IT"
-                args.CountryGroupFlag = False
+                args.CountriesCarSelection = CP_Const.CountriesCarSelection
+                args.CountryGroupFlag = CP_Const.CountryGroupFlag
                 args.MotorId = lMotorID
                 Call CF.setExternalIP()
                 Dim qVeh As List(Of A4Library.A4VehicleIdsByMotor2) = tds.GetVehicleIdsByMotor2(args)
@@ -336,7 +336,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
                         l = New List(Of A4Library.A4VehiclesByIds)
                         ' Builds batches of 25 ids. With 30 ids, n runs 0 to 1 (25, then 5). With
                         ' 50 ids, n runs 0 to 2 and the third pass takes an empty slice.
-                        For n As Integer = 0 To Convert.ToInt32(Math.Truncate(aVehIds.Count / 25)) Step 1
+                        For n As Integer = 0 To aVehIds.Count \ 25 Step 1
                             l.AddRange(get25vehicles(aVehIds.Skip(n * 25).Take(25).ToArray))
                         Next
                         If l.Count = 0 Then
@@ -347,10 +347,9 @@ Partial Public NotInheritable Class Clerk_Parts_Main
                     End If
                 End If
             End If
-            Dim d = New dAggiornaUI(AddressOf aggiornaUI)
             ' This runs off the UI thread, so the result must be marshalled back through the
             ' grid's Dispatcher before any control is touched.
-            dg2.Dispatcher.BeginInvoke(System.Windows.Threading.DispatcherPriority.Normal, d, sMess, l)
+            dg2.Dispatcher.BeginInvoke(System.Windows.Threading.DispatcherPriority.Normal, New dAggiornaUI(AddressOf aggiornaUI), sMess, l)
         Catch ex As Exception
             ' The failure reaches the label the same way, which also resets the cursor.
             dg2.Dispatcher.BeginInvoke(System.Windows.Threading.DispatcherPriority.Normal, New dAggiornaUI(AddressOf aggiornaUI), sMessaggioServizio, Nothing)
@@ -402,7 +401,6 @@ Partial Public NotInheritable Class Clerk_Parts_Main
     Private Sub tcCatParts_SelectionChanged(sender As Object, e As SelectionChangedEventArgs) Handles tcCatParts.SelectionChanged
         'altrimenti da errore quando si sceglie un marchio del filtro prima di avere caricato i dati
         If lbPartsMain IsNot Nothing AndAlso lbPartsMain.Items.Count > 0 Then
-            Dim sSelTab As String = ""
             Dim bePmain As BindingExpression = BindingOperations.GetBindingExpression(lbPartsMain, ItemsControl.ItemsSourceProperty)
             Dim omain As P_MainParts = bePmain.DataItem
             Dim ti As TabControl = CType(sender, TabControl)
@@ -482,13 +480,13 @@ Partial Public NotInheritable Class Clerk_Parts_Main
 
     Private Sub tvCatRicambi_SelectedItemChanged(ByVal sender As Object, ByVal e As System.Windows.RoutedPropertyChangedEventArgs(Of Object))
         If tvCatRicambi.Items.CurrentPosition >= 0 Then
-            Dim ccbb As P_AlberoRicambi = e.NewValue
+            Dim nodo As P_AlberoRicambi = e.NewValue
             ' Only leaf nodes, those with no AlberoRicambiList, load articles.
-            If ccbb IsNot Nothing AndAlso ccbb.AlberoRicambiList Is Nothing Then
+            If nodo IsNot Nothing AndAlso nodo.AlberoRicambiList Is Nothing Then
                 Dim be As BindingExpression = BindingOperations.GetBindingExpression(lbPartsMain, ItemsControl.ItemsSourceProperty)
                 Dim omain As P_MainParts = be.DataItem
-                Call valorizzaArticoli(ccbb, omain, Nothing, Nothing)
-                ccbb.isSelected = False
+                Call valorizzaArticoli(nodo, omain, Nothing, Nothing)
+                nodo.isSelected = False
             End If
         End If
         e.Handled = True

@@ -39,7 +39,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
                 ' Both calls take the car ID from tipiTagliandi(0), so tipiTagliandi needs at
                 ' least one entry.
                 Dim xeTagDoc As XElement = XElement.Parse(ClassCrypt.APICall($"car/{tipiTagliandi(0).AutodataCarID}/doctag.ado"))
-                Dim xeTagData As XElement = XElement.Parse(ClassCrypt.APICall(String.Format($"car/{tipiTagliandi(0).AutodataCarID}/tagdata.ado")))
+                Dim xeTagData As XElement = XElement.Parse(ClassCrypt.APICall($"car/{tipiTagliandi(0).AutodataCarID}/tagdata.ado"))
 
                 ' A table without a "key" attribute throws here, and the catch abandons the whole
                 ' load.
@@ -51,7 +51,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
                     Dim tagHeaVX As IEnumerable(Of XElement) = xeTagAllData.Where(Function(a As XElement) a.Attribute("TAGID").Value.StartsWith("VX_"))
 
                     Dim tagDataVX_Ricambi As IEnumerable(Of XElement) = From result In tagHeaVX
-                                                                        Join campionato In Righe_X_MODELLO On CDec(result.Attribute("ORDTAG").Value) Equals CDec(campionato.Attribute("ORDINE").Value)
+                                                                        Join rigaModello In Righe_X_MODELLO On CDec(result.Attribute("ORDTAG").Value) Equals CDec(rigaModello.Attribute("ORDINE").Value)
                                                                         Select result
 
                     ' This field accumulates over every operation type and keeps rows left by
@@ -67,26 +67,26 @@ Partial Public NotInheritable Class Clerk_Parts_Main
                         xeTagDataRicambi = allDataXE
                     End If
 
-                    Dim groupOinguents = From result In Righe_X_MODELLO
+                    Dim gruppiRicambi = From result In Righe_X_MODELLO
                                          Group Join infotag In xeTagDataRicambi.Select(Function(a) a.Attribute("RIFIDTAGLIANDO").Value).Distinct()
                                              On CDec(result.Attribute("ORDINE").Value) Equals Convert.ToDecimal(infotag.Replace(".", ","))
                                          Into grp = Group
                     ' DefaultIfEmpty makes this a left join. A model row without parts still gives
-                    ' one item, with oingu Nothing. A row with parts gives one item per matching
+                    ' one item, with rifIdTagliando Nothing. A row with parts gives one item per matching
                     ' value.
-                    Dim OinguentTagliando = From a In groupOinguents
-                                            From oingu In a.grp.DefaultIfEmpty
-                                            Select CreateTagliandiFromScheduledModels(a.result, oingu)
+                    Dim tagliandiModello = From a In gruppiRicambi
+                                           From rifIdTagliando In a.grp.DefaultIfEmpty
+                                           Select CreateTagliandiFromScheduledModels(a.result, rifIdTagliando)
 
                     ' Intervals are listed by OrdTag, not in document order.
-                    For Each cazzo In OinguentTagliando.OrderBy(Function(f) f.OrdTag)
+                    For Each tagliando In tagliandiModello.OrderBy(Function(f) f.OrdTag)
                         Dim autoDataScheduledparentNode = New ServiceScheduledTree.AutoDataScheduledParentNode With {
                             .LINKID = tt.AutodataCarID,
-                            .Description = cazzo.Tagliando,
-                            .OperationSeq = cazzo.RifIDTagliando,
-                            .ScheduledChildNodes = If(cazzo.HaRicambi, {New ServiceScheduledTree.AutoDataScheduledChildNode With {
+                            .Description = tagliando.Tagliando,
+                            .OperationSeq = tagliando.RifIDTagliando,
+                            .ScheduledChildNodes = If(tagliando.HaRicambi, {New ServiceScheduledTree.AutoDataScheduledChildNode With {
                                                                          .LINKID = tipiTagliandi(0).AutodataCarID,
-                                                                         .OperationSeq = cazzo.RifIDTagliando,
+                                                                         .OperationSeq = tagliando.RifIDTagliando,
                                                                          .OpText = "+"}}, Nothing)
                             }
                         autoDataScheduledparentNodes.Add(autoDataScheduledparentNode)
@@ -135,7 +135,6 @@ Partial Public NotInheritable Class Clerk_Parts_Main
                     svuotaTreeViewDettagli()
             End Select
         Catch ex As Exception
-            Dim msg As String = ""
             MessageBox.Show(sMessaggioServizio, CP_Const.sNomeApp)
         End Try
         ' This line is reached after both success and a caught failure, so the wait cursor is

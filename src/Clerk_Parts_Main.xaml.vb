@@ -206,7 +206,6 @@ Partial Public NotInheritable Class Clerk_Parts_Main
         ' Mode 4 without a vehicle becomes mode 0, so no vehicle is loaded.
         If iTipoAperturaPass = 4 AndAlso sVeicoloPass.Trim = "" Then
             iTipoApertura = 0 'da chiusura del servizio'
-            Dim sm As String = ""
         Else
             iTipoApertura = iTipoAperturaPass
         End If
@@ -266,7 +265,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
             ' The vehicle string is "manuId,modelId,carId" with an optional fourth part for the
             ' car type. Fewer than three parts throw here, and the empty Catch below leaves the
             ' names unset.
-            Dim sVeic() As String = s.Split(Convert.ToChar(","))
+            Dim sVeic() As String = s.Split(","c)
             sManuID = sVeic(0).Trim
             sModId = sVeic(1).Trim
             sCarID = sVeic(2).Trim : sCarID_Speciale = sCarID
@@ -311,14 +310,14 @@ Partial Public NotInheritable Class Clerk_Parts_Main
 
             Else
                 ' The catalogue needs a numeric car ID, and a non-numeric one throws here.
-                Dim sIds() As Integer? = {CInt(sCarID)}
+                Dim carIds() As Integer? = {CInt(sCarID)}
                 '// set parameter
                 Dim pv As New A4Library.ParamVehicleByIds2
                 pv.Axles = False
                 pv.Cabs = False
-                pv.CarIds = sIds
-                pv.CountryGroupFlag = False
-                pv.CountryUserSetting = "IT"
+                pv.CarIds = carIds
+                pv.CountryGroupFlag = CP_Const.CountryGroupFlag
+                pv.CountryUserSetting = CP_Const.CountryUserSetting
                 pv.MotorCodes = True
                 pv.SecondaryTypes = False
                 pv.VehicleDetails2 = True
@@ -391,7 +390,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
             bTrasformaCarrelloInOrdineFornitore.Visibility = Visibility.Collapsed
 
         Catch ex As Exception
-            MessageBox.Show(sMessaggioServizio.ToString, CP_Const.sNomeApp)
+            MessageBox.Show(sMessaggioServizio, CP_Const.sNomeApp)
             Me.Close()
         End Try
 
@@ -409,7 +408,7 @@ Partial Public NotInheritable Class Clerk_Parts_Main
             tds = New A4TecdocService2
 
         Catch ex As Exception
-            msg = sMessaggioServizio.ToString
+            msg = sMessaggioServizio
         End Try
 
         ' e.Result is always a bgwObjects. An empty sMess means success, and tdsAsinc is Nothing

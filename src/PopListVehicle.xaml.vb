@@ -17,8 +17,8 @@ Public Class PopListVehicle
         Dim vParam As New A4Library.ParamVehicleByIds2
         vParam.Axles = False
         vParam.Cabs = False
-        vParam.CountryGroupFlag = False
-        vParam.CountryUserSetting = "IT"
+        vParam.CountryGroupFlag = CP_Const.CountryGroupFlag
+        vParam.CountryUserSetting = CP_Const.CountryUserSetting
         vParam.MotorCodes = False
         vParam.SecondaryTypes = False
         vParam.VehicleDetails2 = True
