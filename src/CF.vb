@@ -149,9 +149,9 @@ Module CF
             Case Key.A To Key.Z
                 Return k.ToString
             Case Key.D0 To Key.D9
-                Return CInt(k - Key.D0).ToString
+                Return (k - Key.D0).ToString
             Case Key.NumPad0 To Key.NumPad9
-                Return CInt(k - Key.NumPad0).ToString
+                Return (k - Key.NumPad0).ToString
             Case Else
                 Return ""
         End Select

@@ -32,7 +32,7 @@ Module CP_Const
     Friend sNumVer As String = ""
     Friend curClock As Cursor = Nothing
 
-    Friend LinkedTargedTapeValues() As String = {"P", "O", "A"}
+    Friend LinkedTargetTypeValues() As String = {"P", "O", "A"}
 
     Friend Sub valorizzaPath(sPathDatiPass As String, Optional UpdateRichiamiDB As Boolean = True)
 

@@ -219,22 +219,22 @@ Public Class DocumentPaginatorWrapper
                 container.Transform = New MatrixTransform(1.0, 0.0, 0.0, 0.94, 0.0, 0.0)
 
                 ' Create the drawing element to add to the page and render the text to add.
-                Dim g5lpLeft = page.ContentBox.Left
+                Dim contentLeft = page.ContentBox.Left
                 ' The 0.94 vertical scale shrinks the content toward the top edge to free the
                 ' bottom strip. For example, with ContentBox.Bottom at 1100, the content now ends
                 ' at 1034 and the divider line sits at 1035.
-                Dim g5lpRight = page.ContentBox.Right
-                Dim g5lpBottom = page.ContentBox.Bottom
+                Dim contentRight = page.ContentBox.Right
+                Dim contentBottom = page.ContentBox.Bottom
                 ' The right column starts at half the full page width, not at the middle of the
                 ' content box.
-                Dim g5lpMid = page.Size.Width / 2
+                Dim pageMidX = page.Size.Width / 2
 
                 Dim drawingVisualLine1 = New DrawingVisual
 
-                Using drawingContextLine2 = drawingVisualLine1.RenderOpen
-                    drawingContextLine2.DrawLine(
+                Using drawingContextLine1 = drawingVisualLine1.RenderOpen
+                    drawingContextLine1.DrawLine(
                 New System.Windows.Media.Pen(System.Windows.Media.Brushes.Black, 1),
-                New Point(g5lpLeft, g5lpBottom - 65), New Point(g5lpRight, g5lpBottom - 65))
+                New Point(contentLeft, contentBottom - 65), New Point(contentRight, contentBottom - 65))
                 End Using
                 ' Footer visuals go into box before the content container, so the content draws
                 ' over them wherever they overlap.
@@ -248,22 +248,22 @@ Public Class DocumentPaginatorWrapper
                     ' Its label starts 20 units to its right and 55 above the bottom.
                     drawingContextRect1.DrawRectangle(
                 Nothing, New Pen(Brushes.Black, 1),
-                New Rect(New Point(g5lpLeft, g5lpBottom - 54), New Point(g5lpLeft + 10, g5lpBottom - 44)))
+                New Rect(New Point(contentLeft, contentBottom - 54), New Point(contentLeft + 10, contentBottom - 44)))
                 End Using
                 box.Children.Add(drawingVisualRect1)
 
                 Dim drawingVisualString1 = New DrawingVisual
                 Using drawingContextString1 = drawingVisualString1.RenderOpen
-                    Dim stringRapportoTargatoADR As String = "Allegata Stampa - Richiami Ufficiali"
+                    Dim testo As String = "Allegata Stampa - Richiami Ufficiali"
                     Dim formattedText1 As New FormattedText(
-                        stringRapportoTargatoADR,
+                        testo,
                         System.Globalization.CultureInfo.CurrentCulture,
                         FlowDirection.LeftToRight,
                         New Typeface("Arial"),
                         12,
                         Brushes.Black
                     )
-                    drawingContextString1.DrawText(formattedText1, New Point(g5lpLeft + 20, g5lpBottom - 55))
+                    drawingContextString1.DrawText(formattedText1, New Point(contentLeft + 20, contentBottom - 55))
                 End Using
                 box.Children.Add(drawingVisualString1)
 
@@ -272,31 +272,31 @@ Public Class DocumentPaginatorWrapper
                 Using drawingContextRect2 = drawingVisualRect2.RenderOpen
                     drawingContextRect2.DrawRectangle(
                 Nothing, New Pen(Brushes.Black, 1),
-                New Rect(New Point(g5lpMid, g5lpBottom - 54), New Point(g5lpMid + 10, g5lpBottom - 44)))
+                New Rect(New Point(pageMidX, contentBottom - 54), New Point(pageMidX + 10, contentBottom - 44)))
                 End Using
                 box.Children.Add(drawingVisualRect2)
 
 
                 Dim drawingVisualString2 = New DrawingVisual
                 Using drawingContextString2 = drawingVisualString2.RenderOpen
-                    Dim stringRapportoTargatoADR As String = "Allegata Stampa - Lista Controlli Tagliando"
+                    Dim testo As String = "Allegata Stampa - Lista Controlli Tagliando"
                     Dim formattedText2 As New FormattedText(
-                        stringRapportoTargatoADR,
+                        testo,
                         System.Globalization.CultureInfo.CurrentCulture,
                         FlowDirection.LeftToRight,
                         New Typeface("Arial"),
                         12,
                         Brushes.Black
                     )
-                    drawingContextString2.DrawText(formattedText2, New Point(g5lpMid + 20, g5lpBottom - 55))
+                    drawingContextString2.DrawText(formattedText2, New Point(pageMidX + 20, contentBottom - 55))
                 End Using
                 box.Children.Add(drawingVisualString2)
 
                 Dim drawingVisualString3 = New DrawingVisual
                 Using drawingContextString3 = drawingVisualString3.RenderOpen
-                    Dim stringRapportoTargatoADR As String = "DATA ................................................."
+                    Dim testo As String = "DATA ................................................."
                     Dim formattedText3 As New FormattedText(
-                        stringRapportoTargatoADR,
+                        testo,
                         System.Globalization.CultureInfo.CurrentCulture,
                         FlowDirection.LeftToRight,
                         New Typeface("Arial"),
@@ -305,22 +305,22 @@ Public Class DocumentPaginatorWrapper
                     )
                     ' The date and signature lines sit 15 units above the content bottom, below
                     ' the check boxes.
-                    drawingContextString3.DrawText(formattedText3, New Point(g5lpLeft, g5lpBottom - 15))
+                    drawingContextString3.DrawText(formattedText3, New Point(contentLeft, contentBottom - 15))
                 End Using
                 box.Children.Add(drawingVisualString3)
 
                 Dim drawingVisualString4 = New DrawingVisual
                 Using drawingContextString4 = drawingVisualString4.RenderOpen
-                    Dim stringRapportoTargatoADR As String = "FIRMA ................................................."
+                    Dim testo As String = "FIRMA ................................................."
                     Dim formattedText4 As New FormattedText(
-                        stringRapportoTargatoADR,
+                        testo,
                         System.Globalization.CultureInfo.CurrentCulture,
                         FlowDirection.LeftToRight,
                         New Typeface("Arial"),
                         12,
                         Brushes.Black
                     )
-                    drawingContextString4.DrawText(formattedText4, New Point(g5lpMid, g5lpBottom - 15))
+                    drawingContextString4.DrawText(formattedText4, New Point(pageMidX, contentBottom - 15))
                 End Using
                 box.Children.Add(drawingVisualString4)
             End If

@@ -54,13 +54,13 @@ Public Class KtypeVehicle
         End Set
     End Property
 
-    Private _period As DateTime
+    Private _periodFrom As DateTime
     Public Property PeriodFrom As DateTime
         Get
-            Return _period
+            Return _periodFrom
         End Get
         Set(value As DateTime)
-            _period = value
+            _periodFrom = value
             RaisePropertyChanged("PeriodFrom")
         End Set
     End Property

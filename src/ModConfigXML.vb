@@ -112,7 +112,7 @@ Module ModConfigXML
             End If
         Finally
             If Not (fs Is Nothing) Then
-                CType(fs, IDisposable).Dispose()
+                fs.Dispose()
             End If
         End Try
     End Function

@@ -44,7 +44,6 @@ Public Class P_AllestimentoItem : Implements INotifyPropertyChanged
         ' The caller's list is kept by reference, not copied. Later changes to that list show up
         ' here without any notification.
         _carIds = carIdsPass
-        _catalyticConverter = catalyticConverterPass
         _alimentazione = alimentazionePass
     End Sub
 
@@ -66,7 +65,6 @@ Public Class P_AllestimentoItem : Implements INotifyPropertyChanged
     Dim _Modello As String = String.Empty
     Dim _IsSelezionata As Boolean = False
     Dim _ccai As String = String.Empty
-    Dim _cata As String = String.Empty
 
     Dim _catalyticConverter As String = String.Empty
     Dim _carIds As List(Of String) = Nothing

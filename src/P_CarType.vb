@@ -21,10 +21,10 @@ Public Class P_CarType
         Get
             ' Any value that is not an integer from 1 to 3 falls back to the first entry: "2"
             ' gives index 1, "7" or "x" gives index 0.
-            Dim t As String = CP_Const.LinkedTargedTapeValues(0)
+            Dim t As String = CP_Const.LinkedTargetTypeValues(0)
             Dim CarTypeInt As Integer
             If Integer.TryParse(carType, CarTypeInt) Then
-                If 1 <= CarTypeInt And CarTypeInt <= 3 Then t = CP_Const.LinkedTargedTapeValues(CarTypeInt - 1)
+                If 1 <= CarTypeInt And CarTypeInt <= 3 Then t = CP_Const.LinkedTargetTypeValues(CarTypeInt - 1)
             End If
             Return t
         End Get
@@ -32,7 +32,7 @@ Public Class P_CarType
 
     Public Shared ReadOnly Property DefaultLinkedTargetType As String
         Get
-            Return CP_Const.LinkedTargedTapeValues(0)
+            Return CP_Const.LinkedTargetTypeValues(0)
         End Get
     End Property
 

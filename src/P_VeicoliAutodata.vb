@@ -41,7 +41,6 @@ Public Class P_VeicoliAutodata
 
             ' The query is deferred, so each Count below enumerates xeCars again.
             Dim q = From car In xeCars Select ID = car.@ID, CodMotore = car.@CodMotore, Sagoma = car.@Sagoma, Linea = car.@Linea, Kw = car.@Kw, Cv = car.@Cv, Veicolo = car.@Veicolo, Periodo = car.@Periodo
-            Dim cont = q.Count
 
             ' A label part is added only when its attribute differs among the vehicles in this
             ' call; with one vehicle or identical values, names stay bare. A missing attribute
@@ -55,20 +54,20 @@ Public Class P_VeicoliAutodata
 
             ' aggiunta nelle collection del veicolo
             For Each i In q
-                Dim mySquadra = ""
-                If bCodMotore Then mySquadra = mySquadra & " Cod. Motore: " & i.CodMotore
-                If bSagoma Then mySquadra = mySquadra & " Sagoma: " & i.Sagoma
-                If bLinea Then mySquadra = mySquadra & " Linea: " & i.Linea
-                If bKw Then mySquadra = mySquadra & " Kw: " & i.Kw
-                If bCv Then mySquadra = mySquadra & " Cv: " & i.Cv
-                If bPeriodo Then mySquadra = mySquadra & " Periodo: " & i.Periodo
+                Dim sDettagli = ""
+                If bCodMotore Then sDettagli = sDettagli & " Cod. Motore: " & i.CodMotore
+                If bSagoma Then sDettagli = sDettagli & " Sagoma: " & i.Sagoma
+                If bLinea Then sDettagli = sDettagli & " Linea: " & i.Linea
+                If bKw Then sDettagli = sDettagli & " Kw: " & i.Kw
+                If bCv Then sDettagli = sDettagli & " Cv: " & i.Cv
+                If bPeriodo Then sDettagli = sDettagli & " Periodo: " & i.Periodo
 
-                mySquadra = mySquadra.Trim
+                sDettagli = sDettagli.Trim
 
                 ' Example: Veicolo "Golf" with only Kw and Cv differing gives "Golf   ( Kw: 55 Cv:
                 ' 75 )".
-                If mySquadra <> "" Then mySquadra = String.Format("   ( {0} )", mySquadra)
-                Dim myVeicolo = i.Veicolo & mySquadra
+                If sDettagli <> "" Then sDettagli = String.Format("   ( {0} )", sDettagli)
+                Dim myVeicolo = i.Veicolo & sDettagli
                 VeicoliAutodata_1List.Add(New P_VeicoliAutodataItem(i.ID, myVeicolo)) ' aggiunta nella collection che popola YEAR della TABELLA
             Next
 

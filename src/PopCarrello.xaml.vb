@@ -21,9 +21,9 @@ Public Class PopCarrello
 
         prezzo = dPrezzoPass
         prezzoTot = prezzo
-        Dim tryC = New PriceFromDoubleWithZeroConverter()
-        tPrezzo.Text = "Prezzo: " & tryC.Convert(prezzoTot, Nothing, Nothing, Nothing).ToString
-        tryC = Nothing
+        Dim conv = New PriceFromDoubleWithZeroConverter()
+        tPrezzo.Text = "Prezzo: " & conv.Convert(prezzoTot, Nothing, Nothing, Nothing).ToString
+        conv = Nothing
 
         ' This handler is removed in Me_Closed, however the window closes.
         AddHandler TextBoxQuantitaText.quantitaChanged, AddressOf aggiornaPrezzo
@@ -51,9 +51,9 @@ Public Class PopCarrello
         ' shows as zero.
         If s.Length > 0 Then Double.TryParse(s, d)
         prezzoTot = prezzo * d
-        Dim tryC = New PriceFromDoubleWithZeroConverter()
-        tPrezzo.Text = "Prezzo: " & tryC.Convert(prezzoTot, Nothing, Nothing, Nothing).ToString
-        tryC = Nothing
+        Dim conv = New PriceFromDoubleWithZeroConverter()
+        tPrezzo.Text = "Prezzo: " & conv.Convert(prezzoTot, Nothing, Nothing, Nothing).ToString
+        conv = Nothing
     End Sub
 
     Private Sub ciod_Click(sender As Object, e As RoutedEventArgs) Handles ciod.Click
@@ -68,8 +68,8 @@ Public Class PopCarrello
     End Sub
 
     Private Sub Me_KeyUp(sender As Object, e As Input.KeyEventArgs) Handles Me.KeyUp
-        Dim sssKey As String = CF.controllaKey(e.Key)
-        If sssKey = "invio" Then
+        Dim tasto As String = CF.controllaKey(e.Key)
+        If tasto = "invio" Then
             ok()
             chiudi()
         End If

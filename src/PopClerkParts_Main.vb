@@ -43,9 +43,9 @@ Public Class PopClerkParts_Main
     ''' Enter is handled here because bOk is not the default button.
     ''' </summary>
     Private Sub Me_KeyUp(sender As Object, e As KeyEventArgs) Handles Me.KeyUp
-        Dim nome = CF.controllaKey(e.Key)
+        Dim tasto = CF.controllaKey(e.Key)
 
-        Select Case nome
+        Select Case tasto
             Case "invio"
                 ok()
         End Select

@@ -144,7 +144,7 @@ Public Class PopDettagli
 
     Private Sub larghezzaFinestra()
 
-        Dim margine As Integer = 0
+        Dim lrgMax As Integer = 0
         Dim lrg As Integer = 0
 
         ' The value blocks are looked up by the names t1 to t14, so renaming any of them in the
@@ -152,14 +152,14 @@ Public Class PopDettagli
         For j As Integer = 1 To 14
             Dim tBox = CType(FindName("t" & j), TextBlock)
             lrg = Convert.ToInt32(CF.getWidthOfString(tBox.Text, 12))
-            If lrg > margine Then margine = lrg
+            If lrg > lrgMax Then lrgMax = lrg
         Next
 
         'Aggiunge a margine, nella larghezza iniziale una quantita in base alla lerghezza della stringa da inserire. 
-        Dim ll = (margine - 181)
+        Dim lrgExtra = (lrgMax - 181)
         ' The window only ever grows from 450. For example, if the widest value measures 250, the
         ' width becomes 450 + (250 - 181) = 519.
-        If ll > 0 Then Me.Width = 450 + ll
+        If lrgExtra > 0 Then Me.Width = 450 + lrgExtra
     End Sub
 
     Private Sub ciod_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles ciod.Click

@@ -11,9 +11,9 @@ Public Class PopOrdAIWindow
         CF.ensureApplicationResources()
         InitializeComponent()
         tit.Text += sRfPrev
-        Dim pfdwz As New PriceFromDoubleWithZeroConverter
-        lbTot.Content = lbTot.Content.ToString & pfdwz.Convert(sTotale, Nothing, Nothing, Nothing).ToString
-        pfdwz = Nothing
+        Dim conv As New PriceFromDoubleWithZeroConverter
+        lbTot.Content = lbTot.Content.ToString & conv.Convert(sTotale, Nothing, Nothing, Nothing).ToString
+        conv = Nothing
         ' dg.ItemsSource must be bound in XAML to a P_OrdAI; otherwise be is Nothing and the next
         ' line throws.
         Dim be As System.Windows.Data.BindingExpression = BindingOperations.GetBindingExpression(dg, ItemsControl.ItemsSourceProperty)

@@ -36,14 +36,14 @@ Public Class PopTarga
 
     Private Sub ok()
         ' Inner spaces are removed as well, so " ab 12 cd " becomes "AB12CD".
-        Dim test As String = tTarga.Text.Trim.ToUpper.Replace(" ", "")
-        If test = "" Then
+        Dim sTarga As String = tTarga.Text.Trim.ToUpper.Replace(" ", "")
+        If sTarga = "" Then
             ' Focus goes to the invisible box so that its LostFocus hides the warning once the
             ' user moves on.
             tFocusAvvisi.Focus()
             lAvvisiParts.Visibility = Visibility.Visible
         Else
-            _targa = test
+            _targa = sTarga
             _codVIN = tCodVin.Text.Trim.ToUpper.Replace(" ", "")
             Me.DialogResult = True
             Close()

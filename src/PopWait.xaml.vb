@@ -69,12 +69,12 @@ Public Class PopWait
 
         ' Zero depth with a blur of 10 spreads the white shadow evenly around the button, like a
         ' glow.
-        Dim ddd As New DropShadowEffect
-        ddd.ShadowDepth = 0
-        ddd.BlurRadius = 10
-        ddd.Color = Colors.White
+        Dim ombra As New DropShadowEffect
+        ombra.ShadowDepth = 0
+        ombra.BlurRadius = 10
+        ombra.Color = Colors.White
 
-        bx.Effect = ddd
+        bx.Effect = ombra
 
         e.Handled = True
     End Sub
@@ -231,16 +231,16 @@ Public Class PopWait
     ''' Clears every writable local value (From, To, Duration) so the next step sets up a blank
     ''' animation. Read-only properties are skipped because ClearValue throws on them.
     ''' </summary>
-    Private Sub ResettaDA(uie As DoubleAnimation)
+    Private Sub ResettaDA(da As DoubleAnimation)
         ' serve per le animazioni del "background"
         ' ripristina la delegate action
         ' lo so' e' obbrobrioso ma non ho trovato un'altra soluzione
         ' e comunque e' un'unica variabile
-        Dim disProps = uie.GetLocalValueEnumerator()
+        Dim disProps = da.GetLocalValueEnumerator()
         While disProps.MoveNext()
             Dim currentProp = disProps.Current.Property
             If Not currentProp.ReadOnly Then
-                uie.ClearValue(currentProp)
+                da.ClearValue(currentProp)
             End If
         End While
 

@@ -15,7 +15,7 @@ Public Class TextBoxSelAllOnFocus
             "SelAllOnFocus",
             GetType(Boolean),
             GetType(TextBoxSelAllOnFocus),
-            New UIPropertyMetadata(False, New PropertyChangedCallback(AddressOf OnLeaveNumericChanged)))
+            New UIPropertyMetadata(False, New PropertyChangedCallback(AddressOf OnSelAllOnFocusChanged)))
 
     Public Shared Function GetSelAllOnFocus(_textBox As TextBox) As Boolean
         Return System.Convert.ToBoolean(_textBox.GetValue(SelAllOnFocusProperty))
@@ -29,7 +29,7 @@ Public Class TextBoxSelAllOnFocus
     ''' Runs only when the value actually changes, so setting True twice does not add the
     ''' handler twice. False removes it, and removing a handler never added does nothing.
     ''' </summary>
-    Private Shared Sub OnLeaveNumericChanged(sender As DependencyObject, e As DependencyPropertyChangedEventArgs)
+    Private Shared Sub OnSelAllOnFocusChanged(sender As DependencyObject, e As DependencyPropertyChangedEventArgs)
         Dim _senderTextBox As System.Windows.Controls.TextBox = DirectCast(sender, System.Windows.Controls.TextBox)
 
         If _senderTextBox IsNot Nothing Then

@@ -59,8 +59,7 @@ Class comparerA4GenericArticlesByManufacturer6D
     End Function
     Friend Function PrendiCodiceHash(_item As A4GenericArticlesByManufacturer6D) As Integer Implements System.Collections.Generic.IEqualityComparer(Of A4GenericArticlesByManufacturer6D).GetHashCode
         If _item Is Nothing Then Return 0
-        Dim key1 As Integer = (_item.GenericArticleId).GetHashCode
-        Return key1
+        Return _item.GenericArticleId.GetHashCode
     End Function
 
 End Class

@@ -5,8 +5,8 @@ Imports System.Windows.Media
 
 Public Class PopDatiAzienda
     Private Sub Me_KeyUp(sender As Object, e As KeyEventArgs) Handles Me.KeyUp
-        Dim ss As String = CF.controllaKey(e.Key)
-        If ss = "invio" Then
+        Dim tasto As String = CF.controllaKey(e.Key)
+        If tasto = "invio" Then
             ok()
         End If
     End Sub
@@ -16,7 +16,6 @@ Public Class PopDatiAzienda
     End Sub
     Private Sub ok()
         Try
-            Dim msg As String = ""
             Dim rag As String = tRagSoc.Text.Trim()
             Dim piva As String = tPartitaIVA.Text.Trim()
             Dim attCampoObb As String = "Attenzione: il campo '{0}' è obbligatorio!"

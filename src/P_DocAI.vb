@@ -3,7 +3,6 @@
 ''' bound to ListaDocAI stay attached when the list is reloaded.
 ''' </summary>
 Public Class P_DocAI
-    Inherits Object
 
 #Region "Dichiarazioni"
     Private _ListaDocAI As New ObjectModel.ObservableCollection(Of P_DocAIItem)
